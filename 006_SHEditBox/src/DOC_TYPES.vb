@@ -1,0 +1,14 @@
+Option Strict On
+Option Explicit On 
+
+Public Enum DOC_TYPES As Short
+    UNKNOWN = 0
+    SQS
+    SQF
+    EXT
+    CSV
+    SQM
+    HTM
+    TXT
+    CPP
+End Enum
