@@ -705,6 +705,21 @@ Public NotInheritable Class RTB
         End If
     End Function
 
+    ''' <summary>
+    ''' Returns the word at iPos; Keyword gets its dictionary spelling when the word is a keyword,
+    ''' otherwise Nothing.
+    ''' </summary>
+    Public Function GetCommandHelp(ByVal iPos As Integer, ByRef Keyword As String) As String
+        Dim ChRg As New CHARRANGE
+        Dim Word As String = GetWordFromPos(ChRg, iPos)
+
+        Keyword = Nothing
+        If Not Word Is Nothing AndAlso Word.Length > 0 AndAlso m_KwdDict.Exists(Word) Then
+            Keyword = CStr(m_KwdDict.Item(Word))
+        End If
+        Return Word
+    End Function
+
     Public Function GetFirstCharIndexOfLine(Optional ByVal iLineIndex As Integer = -1, Optional ByVal JumpTo As Boolean = False) As Integer
         Dim iPos As Integer = SendMessage(Handle(), EM_LINEINDEX, iLineIndex, 0)
 
