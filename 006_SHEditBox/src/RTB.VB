@@ -1406,7 +1406,8 @@ exit_sub:
     End Sub
 
     Protected Overrides Sub OnForeColorChanged(ByVal e As System.EventArgs)
-        m_DocColors.Text = ForeColor
+        ' Mono's RichTextBox sets ForeColor in its constructor, before m_DocColors exists; New sets it again.
+        If Not m_DocColors Is Nothing Then m_DocColors.Text = ForeColor
         MyBase.OnForeColorChanged(e)
     End Sub
 
