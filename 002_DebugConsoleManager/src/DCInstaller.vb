@@ -66,11 +66,11 @@ Public Class DCInstaller
 
         If bRes Then
             'Check the description files only if the scripts are OK
-            bRes = CompareStringtables(ErrorFiles, "Data\DebugConsole\" & DefsFiles(1), m_sMissDir & DefsFiles(1), True)
+            bRes = CompareStringtables(ErrorFiles, "Data/DebugConsole/" & DefsFiles(1), m_sMissDir & DefsFiles(1), True)
         Else
             'Check the description even if the scripts are NOT OK
             'This can occur, when scripts are modified, not installed or the installation failed and we want to check the status
-            CompareStringtables(ErrorFiles, "Data\DebugConsole\" & DefsFiles(1), m_sMissDir & DefsFiles(1), True)
+            CompareStringtables(ErrorFiles, "Data/DebugConsole/" & DefsFiles(1), m_sMissDir & DefsFiles(1), True)
         End If
 
         Return bRes
@@ -278,7 +278,7 @@ Public Class DCInstaller
         'Check script files
         For Each sFile In ScriptFiles
             ' Every file is compared even after a failure, so each one gets its own entry.
-            If CompareFiles(ErrorFiles, "Data\DebugConsole\DebugDLGScripts\" & sFile, m_sMissDir & MISS_DC_SCRIPT_DIR & sFile, False) = False Then bRes = False
+            If CompareFiles(ErrorFiles, "Data/DebugConsole/DebugDLGScripts/" & sFile, m_sMissDir & MISS_DC_SCRIPT_DIR & sFile, False) = False Then bRes = False
         Next
 
         'check description in fescatter_dlgs.csv as well
@@ -512,7 +512,7 @@ Public Class DCInstaller
         'Check if the target stringtable file exists
         If File.Exists(m_sMissDir & DefsFiles(1)) = False Then Return False
 
-        fiSource = New FileInfo("Data\DebugConsole\" & DefsFiles(1))
+        fiSource = New FileInfo("Data/DebugConsole/" & DefsFiles(1))
         fiInstalled = New FileInfo(m_sMissDir & DefsFiles(1))
 
         'Perform compare the stringtables to see if the commands are there
@@ -771,7 +771,7 @@ Public Class DCInstaller
                 Dim csvTranstlationParser As CSVParser
                 Dim fiCreatedFile As FileInfo
                 Dim sText As String
-                csvSourceParser = New CSVParser(New FileInfo("Data\DebugConsole\" & DefsFiles(1)))
+                csvSourceParser = New CSVParser(New FileInfo("Data/DebugConsole/" & DefsFiles(1)))
                 csvTranstlationParser = New CSVParser(New FileInfo(m_sMissDir & DefsFiles(1)))
 
                 ' When the existing stringtable has no valid header, the file is rebuilt in this

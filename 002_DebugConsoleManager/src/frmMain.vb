@@ -182,7 +182,7 @@ Public Class frmMain
         Me.lbState.SelectedIndex = Me.lbState.Items.Count - 1
         ' This relative path is resolved against the current working directory, not the mission
         ' folder.
-        If IO.File.Exists("Data\DebugConsole\DC_ReadMe.txt") Then
+        If IO.File.Exists("Data/DebugConsole/DC_ReadMe.txt") Then
             IO.File.Copy("Data\DebugConsole\DC_ReadMe.txt", m_sMissDir + "DC_ReadMe.txt", True)
             Me.lbState.Items.Add(ST_CHECK_README(gnLang))
             Me.lbState.SelectedIndex = Me.lbState.Items.Count - 1

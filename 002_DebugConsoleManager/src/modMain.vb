@@ -5,8 +5,8 @@ Option Infer Off
 Imports System.IO, System.Threading
 
 Public Module modMain
-  Public Const SCRIPT_DIR As String = "Data\DebugConsole\DebugDLGScripts\"
-  Public Const DEFS_DIR As String = "Data\DebugConsole\"
+  Public Const SCRIPT_DIR As String = "Data/DebugConsole/DebugDLGScripts/"
+  Public Const DEFS_DIR As String = "Data/DebugConsole/"
   Public MainFrame As frmMain
   ' Jazyk aplikace
   Public gnLang As Short
