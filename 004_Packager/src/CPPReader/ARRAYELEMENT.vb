@@ -3,8 +3,8 @@ Option Strict On
 
 Namespace CPPReader
 ''' <summary>
-''' The value lives in an Object array: one slot for STRING or SIGNED_INT, and one slot per element
-''' for ARRAY.
+''' The value lives in an Object array: one slot for STRING, SINGLE or SIGNED_INT, and one slot per
+''' element for ARRAY.
 ''' </summary>
 Public Structure ARRAYELEMENT
     Private m_Type As ITEM_SUBTYPES
@@ -16,11 +16,11 @@ Public Structure ARRAYELEMENT
         End Get
         Set(ByVal Value As ITEM_SUBTYPES)
 
-            ' Only ARRAY, SIGNED_INT and STRING are kept. Any other value, SINGLE included, resets
-            ' the type to NOT_SET and drops the value. Switching between kept types leaves m_Value
+            ' Only ARRAY, SIGNED_INT, SINGLE and STRING are kept. Any other value resets the type
+            ' to NOT_SET and drops the value. Switching between kept types leaves m_Value
             ' as it was.
             Select Case Value
-                Case ITEM_SUBTYPES.ARRAY, ITEM_SUBTYPES.SIGNED_INT, ITEM_SUBTYPES.STRING
+                Case ITEM_SUBTYPES.ARRAY, ITEM_SUBTYPES.SIGNED_INT, ITEM_SUBTYPES.SINGLE, ITEM_SUBTYPES.STRING
                     m_Type = Value
 
                 Case Else
@@ -47,6 +47,9 @@ Public Structure ARRAYELEMENT
                 Case ITEM_SUBTYPES.SIGNED_INT
                     Return CInt(m_Value(0))
 
+                Case ITEM_SUBTYPES.SINGLE
+                    Return CSng(m_Value(0))
+
                 Case ITEM_SUBTYPES.ARRAY
                     Return m_Value
 
@@ -72,6 +75,10 @@ Public Structure ARRAYELEMENT
                         m_Value = Nothing
                         Throw New ArgumentException("If the Type member is set to ITEM_SUBTYPES.SIGNED_INT the value must be covertible to Signed Integer.", "oValue")
                     End Try
+
+                Case ITEM_SUBTYPES.SINGLE
+                    ReDim m_Value(0)
+                    m_Value(0) = Convert.ToSingle(newValue)
 
                 ' For ARRAY each assignment appends one ARRAYELEMENT instead of replacing. The
                 ' first goes to index 0 and the next to index 1.

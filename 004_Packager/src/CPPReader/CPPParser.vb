@@ -13,6 +13,8 @@ Public Class CPPParser
 
     Private m_PredefinedConstants As Hashtable
     Private m_Constants As Hashtable
+    ' The class whose body is being read: m_Root at the top level.
+    Private m_CurrNode As ClassNode
 
 
     Private m_iUBoundIN As Integer
@@ -45,7 +47,7 @@ Public Class CPPParser
     Public Function Parse() As Boolean
         If m_BytesIN Is Nothing Then
             Return True
-        ElseIf m_BytesIN.GetLength(0) <> 0 Then
+        ElseIf m_BytesIN.GetLength(0) = 0 Then
             Return True
         End If
 
@@ -56,7 +58,11 @@ Public Class CPPParser
 
         ' This is the last valid index, so 10 input bytes give 9. Every scanning loop stops here.
         m_iUBoundIN = m_BytesIN.GetUpperBound(0)
+        m_Constants = New Hashtable
+        m_CurrNode = m_Root
 
+        DoParse()
+        Return True
     End Function
 
     Private Sub DoParse()
@@ -82,7 +88,58 @@ Public Class CPPParser
 
     End Sub
 
+    ''' <summary>
+    ''' Starts on the class name and stops on the "}" that closes the body. Only then is the class
+    ''' added to m_CurrNode, with ClassRange holding the name's first byte, the "{" and the "}". A
+    ''' forbidden name, a declaration without a body or a body that never closes adds nothing.
+    ''' </summary>
     Private Sub ParseClass()
+        Dim oNode As ClassNode
+        Dim oScope As ClassNode
+        Dim Range As CHARRANGE
+        Dim sBaseName As String
+
+        ' The name ends at a separator, ":" or "{", and only its own bytes are checked.
+        Range.cpMin = m_iPosition
+        oNode = New ClassNode(m_CurrNode, System.Text.Encoding.Default.GetString(GetWordBytes()))
+        Range.cpMax = m_iPosition - 1
+        GoToNextSignificantByte()
+        If m_BOF OrElse RangeContainsRestrictedChar(Range) Then Exit Sub
+
+        ' ":" names the base class, looked up among the classes already read in this body or in
+        ' the bodies around it.
+        If m_BytesIN(m_iPosition) = Convert.ToByte(":"c) Then
+            m_iPosition += 1
+            GoToNextSignificantByte()
+            sBaseName = System.Text.Encoding.Default.GetString(GetWordBytes())
+            GoToNextSignificantByte()
+            oScope = m_CurrNode
+            Do Until oScope Is Nothing OrElse oScope.Nodes.NameExists(sBaseName)
+                oScope = oScope.ParentNode
+            Loop
+            If Not oScope Is Nothing Then oNode.BaseClassNode = oScope.Nodes(sBaseName)
+        End If
+        If m_BOF OrElse m_BytesIN(m_iPosition) <> Convert.ToByte("{"c) Then Exit Sub
+        oNode.ClassRange = New CLASSRANGE(Range.cpMin, m_iPosition, 0)
+
+        ' The body is read like DoParse reads the input, with "}" ending it.
+        m_CurrNode = oNode
+        For m_iPosition = m_iPosition + 1 To m_iUBoundIN
+            GoToNextSignificantByte()
+            If m_BOF Then Exit For
+            If m_BytesIN(m_iPosition) = Convert.ToByte("}"c) Then
+                oNode.ClassRange.cpLast = m_iPosition
+                oNode.ParentNode.Nodes.Add(oNode)
+                Exit For
+            ElseIf IsClassDeclarator() Then
+                m_iPosition += m_nClassDeclarator.GetLength(0)
+                GoToNextSignificantByte()
+                ParseClass()
+            Else
+                ParseProperty()
+            End If
+        Next
+        m_CurrNode = oNode.ParentNode
 
     End Sub
 
@@ -109,14 +166,47 @@ Public Class CPPParser
         GoToNextSignificantByte()
         nValueType = ParseValue(vValue)
 
+        ' Only integer constants are kept, under the name as written.
         If nValueType = ITEM_SUBTYPES.SIGNED_INT Then
-
+            m_Constants(System.Text.Encoding.Default.GetString(m_BytesIN, Range.cpMin, Range.cpMax - Range.cpMin)) = vValue
         End If
 
     End Sub
 
+    ''' <summary>
+    ''' Reads "name = value" or "name[] = {...}" into a CLASSITEM of m_CurrNode and stops on the
+    ''' value's last byte; the ";" after it is skipped as an empty name.
+    ''' </summary>
     Private Sub ParseProperty()
+        Dim oItem As New CLASSITEM
+        Dim Range As CHARRANGE
 
+        ' The name ends at a separator, "=" or "[", and only its own bytes are checked.
+        Range.cpMin = m_iPosition
+        oItem.Name = System.Text.Encoding.Default.GetString(GetWordBytes())
+        Range.cpMax = m_iPosition - 1
+        If oItem.Name.Length = 0 OrElse RangeContainsRestrictedChar(Range) Then Exit Sub
+
+        GoToNextSignificantByte()
+        oItem.Type = CLASS_ITEM_TYPES.PROPERTY
+        If Not m_BOF AndAlso m_BytesIN(m_iPosition) = Convert.ToByte("["c) Then
+            oItem.Type = CLASS_ITEM_TYPES.ARRAY
+            m_iPosition += 2
+            GoToNextSignificantByte()
+        End If
+        If m_BOF OrElse m_BytesIN(m_iPosition) <> Convert.ToByte("="c) Then Exit Sub
+        m_iPosition += 1
+        GoToNextSignificantByte()
+        If m_BOF Then Exit Sub
+
+        If oItem.Type = CLASS_ITEM_TYPES.PROPERTY Then
+            ParseArrayElement(oItem.Value)
+        ElseIf m_BytesIN(m_iPosition) = Convert.ToByte("{"c) Then
+            ParseArray(oItem.Elements)
+        Else
+            Exit Sub
+        End If
+        m_CurrNode.Items.Add(oItem)
     End Sub
 
 
@@ -127,6 +217,7 @@ Public Class CPPParser
 
         nValueType = ITEM_SUBTYPES.NOT_SET
 
+        ' The cursor ends on the value's last byte. An array is left on its "{" for ParseArray.
         Range.cpMin = m_iPosition
 
         ' The kind of value is chosen by its first byte: a quote gives STRING, "{" gives ARRAY, a
@@ -144,9 +235,10 @@ Public Class CPPParser
 
                 Case Convert.ToByte("0"c) To Convert.ToByte("9"c)
 
-                    ' A numeric literal ends at the next separator, which becomes the inclusive
-                    ' end of Range.
-                    GoToNextNotSignificantByte()
+                    ' A numeric literal is the word at the cursor, and its last byte becomes the
+                    ' inclusive end of Range.
+                    oValue = Val(System.Text.Encoding.Default.GetString(GetWordBytes()))
+                    m_iPosition -= 1
                     Range.cpMax = m_iPosition
 
                     nValueType = RangeIsIntOrFloat(Range)
@@ -168,9 +260,17 @@ Public Class CPPParser
 
         Select Case nValueType
             Case ITEM_SUBTYPES.STRING
-                ValueEndPos = Array.IndexOf(m_BytesIN, Convert.ToByte(""""c), m_iPosition)
+                ValueEndPos = Array.IndexOf(m_BytesIN, Convert.ToByte(""""c), m_iPosition + 1)
+                ' An unclosed string runs to the end of the input.
+                If ValueEndPos = -1 Then ValueEndPos = m_iUBoundIN + 1
+                oValue = System.Text.Encoding.Default.GetString(m_BytesIN, m_iPosition + 1, ValueEndPos - m_iPosition - 1)
+                m_iPosition = ValueEndPos
 
             Case ITEM_SUBTYPES.SINGLE, ITEM_SUBTYPES.SIGNED_INT
+                ' A word names a #define constant; an unknown one has no value.
+                oValue = m_Constants(System.Text.Encoding.Default.GetString(GetWordBytes()))
+                m_iPosition -= 1
+                If oValue Is Nothing Then nValueType = ITEM_SUBTYPES.NOT_SET
 
             Case ITEM_SUBTYPES.ARRAY
 
@@ -180,16 +280,63 @@ Public Class CPPParser
         Return nValueType
     End Function
 
-    Private Sub ParseArray()
+    ''' <summary>
+    ''' Starts on "{" and stops on the "}" that closes it, or past the end of the input. Each
+    ''' element is read where it starts, and Next steps over the "," after it.
+    ''' </summary>
+    Private Sub ParseArray(ByRef oElements() As ARRAYELEMENT)
+        oElements = New ARRAYELEMENT() {}
 
+        For m_iPosition = m_iPosition + 1 To m_iUBoundIN
+            GoToNextSignificantByte()
+            If m_BOF OrElse m_BytesIN(m_iPosition) = Convert.ToByte("}"c) Then Exit For
+            If m_BytesIN(m_iPosition) <> Convert.ToByte(","c) Then
+                ReDim Preserve oElements(oElements.Length)
+                ParseArrayElement(oElements(oElements.GetUpperBound(0)))
+            End If
+        Next
     End Sub
 
-    Private Sub ParseArrayElement()
+    ''' <summary>
+    ''' Reads the value at the cursor into oElement. A nested array is assigned one element at a
+    ''' time, which appends each to oElement.
+    ''' </summary>
+    Private Sub ParseArrayElement(ByRef oElement As ARRAYELEMENT)
+        Dim vValue As Object = Nothing
+        Dim oElements() As ARRAYELEMENT = Nothing
 
+        oElement.Type = ParseValue(vValue)
+        If oElement.Type <> ITEM_SUBTYPES.ARRAY Then
+            oElement.Value = vValue
+            Exit Sub
+        End If
+
+        ParseArray(oElements)
+        For Each oNested As ARRAYELEMENT In oElements
+            oElement.Value = oNested
+        Next
     End Sub
 
+    ''' <summary>
+    ''' Returns the bytes from the cursor up to the first separator or one of , : ; = [ ] { }, and
+    ''' leaves the cursor on that byte, or at m_iUBoundIN + 1 when the input ends first.
+    ''' </summary>
     Private Function GetWordBytes() As Byte()
+        Dim iFirst As Integer = m_iPosition
+        Dim nResult() As Byte
 
+        For m_iPosition = m_iPosition To m_iUBoundIN
+            Select Case m_BytesIN(m_iPosition)
+                Case Is < Convert.ToByte("!"c), Convert.ToByte(","c), Convert.ToByte(":"c), Convert.ToByte(";"c), _
+                    Convert.ToByte("="c), Convert.ToByte("["c), Convert.ToByte("]"c), Convert.ToByte("{"c), Convert.ToByte("}"c)
+
+                    Exit For
+            End Select
+        Next
+
+        ReDim nResult(m_iPosition - iFirst - 1)
+        Array.Copy(m_BytesIN, iFirst, nResult, 0, nResult.Length)
+        Return nResult
     End Function
 
     ''' <summary>
@@ -228,9 +375,9 @@ Public Class CPPParser
     End Function
 
     ''' <summary>
-    ''' The result comes from the last digit or dot read before a terminator: each digit sets
-    ''' SIGNED_INT and the first dot sets SINGLE. A second dot, or any other byte, gives NOT_SET. A
-    ''' range that starts on a terminator stays NOT_SET.
+    ''' Reads up to a terminator: digits give SIGNED_INT, and one dot among them gives SINGLE. A
+    ''' second dot, or any other byte, gives NOT_SET. A range that starts on a terminator stays
+    ''' NOT_SET.
     ''' </summary>
     Private Function RangeIsIntOrFloat(ByVal Rng As CHARRANGE) As ITEM_SUBTYPES
         'ITEM_SUBTYPES.NOT_SET  - if range is invalid
@@ -258,7 +405,7 @@ Public Class CPPParser
 
                 Case Convert.ToByte("0"c) To Convert.ToByte("9"c)
 
-                    nResult = ITEM_SUBTYPES.SIGNED_INT
+                    If Not SinglePointFound Then nResult = ITEM_SUBTYPES.SIGNED_INT
 
                 ' Separators, "(" to "+", "-" and "/" end the number, so "12+3" is read only up to
                 ' "12".
