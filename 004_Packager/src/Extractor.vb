@@ -481,7 +481,7 @@ Cleanup:
 
     ''' <summary>
     ''' Throws FileNotFoundException if the path is gone. Locks the whole file against other
-    ''' processes until CloseFile.
+    ''' processes until CloseFile; not on Unix, where Mono cannot lock a read-only stream.
     ''' </summary>
     Private Sub LoadFile()
         If Not File.Exists(m_PkI.PackageFullName) Then Throw New FileNotFoundException("File doesn't exist in the specified location.", "filePath")
