@@ -486,7 +486,8 @@ Cleanup:
     Private Sub LoadFile()
         If Not File.Exists(m_PkI.PackageFullName) Then Throw New FileNotFoundException("File doesn't exist in the specified location.", "filePath")
         m_FS = New FileStream(m_PkI.PackageFullName, FileMode.Open, FileAccess.Read)
-        m_FS.Lock(0, m_FS.Length)
+        ' Mono on Unix takes a write lock, which this read-only stream can't hold.
+        If Path.DirectorySeparatorChar = "\"c Then m_FS.Lock(0, m_FS.Length)
     End Sub
 
     Private Sub CloseFile()

@@ -227,7 +227,7 @@ Public Class frmMain
         Dim nDirInfo As New DirectoryInfo(m_PkI.ExtractionPath)
         ' The parent of the mission folder, e.g. "C:\Missions\Foo" gives "C:\Missions". The log
         ' goes there as "<Name>.log".
-        Dim sDir As String = nDirInfo.FullName.Substring(0, nDirInfo.FullName.LastIndexOf(String.Concat("\", nDirInfo.Name)))
+        Dim sDir As String = nDirInfo.FullName.Substring(0, nDirInfo.FullName.LastIndexOf(String.Concat(Path.DirectorySeparatorChar, nDirInfo.Name)))
 
         Dim sFilesList() As String
         Dim NumFilesCompressed As Integer = m_Compressor.CompressFolder(sDir, sFilesList)
@@ -376,7 +376,7 @@ Public Class frmMain
 
             ' Stored relative to the mission folder, e.g. "C:\M\Foo\sub\a.sqs" with path
             ' "C:\M\Foo" gives "sub\a.sqs".
-            m_PkI.Files(m_PkI.Files.GetUpperBound(0)).PackedFullName = fiFile.FullName.Replace(m_PkI.ExtractionPath & "\", String.Empty)
+            m_PkI.Files(m_PkI.Files.GetUpperBound(0)).PackedFullName = fiFile.FullName.Replace(m_PkI.ExtractionPath & Path.DirectorySeparatorChar, String.Empty)
             m_PkI.Files(m_PkI.Files.GetUpperBound(0)).Name = fiFile.Name
             m_PkI.Files(m_PkI.Files.GetUpperBound(0)).Compressed = bCompressFlag
             m_PkI.Files(m_PkI.Files.GetUpperBound(0)).FileTimeStamp = modGlb.DateTimeToUnixTimeStamp(fiFile.LastWriteTime, True)
@@ -729,11 +729,11 @@ Public Class frmMain
             Case 32767
 
                 Select Case m.WParam.ToInt32
-                    Case OFPMDE_INTERCOMM_MSGS.BEGIN
+                    Case OFPMDE_INTERCOMM_TYPES.SEND_HANDLE
                         goHwndOwner = m.LParam
                         m.Result = New IntPtr(1)
 
-                    Case OFPMDE_INTERCOMM_MSGS.EXTRACT_OFP_PACK, OFPMDE_INTERCOMM_MSGS.COMPRESS_OFP_PACK
+                    Case OFPMDE_INTERCOMM_TYPES.FILE_SEND, OFPMDE_INTERCOMM_TYPES.DIR_SEND
                         Dim nLength As Integer = m.LParam.ToInt32
                         If nLength >= 0 Then
                             ' A length of 0 gives an empty buffer (upper bound -1), so no byte
@@ -762,7 +762,7 @@ Public Class frmMain
                 If m_nFileOrDirFullNameBytes Is Nothing Then Exit Select
 
                 Select Case m.WParam.ToInt32
-                    Case OFPMDE_INTERCOMM_MSGS.EXTRACT_OFP_PACK
+                    Case OFPMDE_INTERCOMM_TYPES.FILE_SEND
                         ' The bytes are decoded with the system ANSI code page, the same encoding
                         ' NotifyOFPMDE uses when sending.
                         SelPBO(New String(System.Text.Encoding.Default.GetChars(m_nFileOrDirFullNameBytes)))
@@ -770,7 +770,7 @@ Public Class frmMain
                         SetForegroundWindow(Me.Handle)
                         m.Result = New IntPtr(1)
 
-                    Case OFPMDE_INTERCOMM_MSGS.COMPRESS_OFP_PACK
+                    Case OFPMDE_INTERCOMM_TYPES.DIR_SEND
                         SelDir(New String(System.Text.Encoding.Default.GetChars(m_nFileOrDirFullNameBytes)))
                         If Me.WindowState = FormWindowState.Minimized Then Me.WindowState = FormWindowState.Normal
                         SetForegroundWindow(Me.Handle)
