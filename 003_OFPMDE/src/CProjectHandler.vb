@@ -458,7 +458,7 @@ Public Class CProjectHandler
             Select Case GetTypeFromExt(fi.Extension.Replace(".", ""))
                 ' Supported types open in the editor. A focus failure is ignored because the file
                 ' is already open.
-                Case Is <> DOC_TYPES.DOC_UNSUPPORTED
+                Case Is <> DOC_TYPES.UNKNOWN
                     FileOpen(fi.FullName, True)
                     Try
                         Docs(giCurDoc).Focus()
@@ -466,7 +466,7 @@ Public Class CProjectHandler
                     Catch excp As Exception
 
                     End Try
-                Case DOC_TYPES.DOC_UNSUPPORTED
+                Case DOC_TYPES.UNKNOWN
                     If IsExternalyHandledFile(fi.Extension) Then
                         OpenExternalyHandledFile(fi)
                     Else

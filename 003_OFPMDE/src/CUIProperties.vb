@@ -280,8 +280,8 @@ Partial Public Class CUIProperties
 
         LastProjPath = OFPDir
 
-        KwdCasing = KWD_CASING_TYPES.AllLower
-        KwdSignfHandling = SIGNIFICANT_KWD_HANDLING.Upper
+        KwdCasing = KWD_CASING_TYPES.NORMAL
+        KwdSignfHandling = SIGNIFICANT_KWD_HANDLING.CONVERT_TO_LOWER
         FileOnStartup = CUIProperties.STARTUP_FILE.SQS
 
         UnderlineIncorrectCode = True
@@ -533,7 +533,7 @@ Partial Public Class CUIProperties
         m_LastOpenFilePath = CStr(RegOFPMDE.GetValue("LastOF", OFPDir))
         m_LastSaveFilePath = CStr(RegOFPMDE.GetValue("LastSF", OFPDir))
         LastProjPath = CStr(RegOFPMDE.GetValue("LastProj", OFPDir))
-        KwdCasing = CShort(RegOFPMDE.GetValue("KwdCasing", KWD_CASING_TYPES.AllLower))
+        KwdCasing = CShort(RegOFPMDE.GetValue("KwdCasing", KWD_CASING_TYPES.NORMAL))
         ' Setting the property, not the field, calls ChangeKwdDictFirstChars when the stored
         ' value differs from the current one.
         KwdFirstCharUpper = CBool(RegOFPMDE.GetValue("KwdFirstCharUpper", KwdFirstCharUpper))

@@ -132,11 +132,11 @@ Friend NotInheritable Class CCodeInfoTimer
 		' Late-bound under Option Strict Off; other document types create no collector but still
 		' end the wait.
 		Select Case oRTB.m_DocType
-			Case SHEditBox.DOC_TYPES.DT_SQS
+			Case SHEditBox.DOC_TYPES.SQS
 				pCodeInfo = New CodeInfoCollectorSQS(oRTB, m_arrNewListItems)
-			Case SHEditBox.DOC_TYPES.DT_SQF
+			Case SHEditBox.DOC_TYPES.SQF
 				pCodeInfo = New CodeInfoCollectorSQF(oRTB)
-			Case SHEditBox.DOC_TYPES.DT_SQM, SHEditBox.DOC_TYPES.DT_CNF, SHEditBox.DOC_TYPES.DT_CPP
+			Case SHEditBox.DOC_TYPES.SQM, SHEditBox.DOC_TYPES.CNF, SHEditBox.DOC_TYPES.CPP
 				pCodeInfo = New CodeInfoCollectorEXT(oRTB, m_arrNewTreeNodes)
 		End Select
 		' From here on errors are ignored, so exitFlag is still set and the Tick loop can end.

@@ -378,12 +378,12 @@ Public Class frmDoc
 
                 'display CSV header error if any
                 Select Case RTB.m_CSVHeaderError
-                    Case CSV_HEADER_ERRORS.FIRST_FIELD
+                    Case CSV_HEADER_ERRORS.BAD_FIRST_FIELD
                         item = New ListViewItem
                         item.SubItems(0).Text = GetRsc("ERR_CSV_BAD_HEADER_FIRST_FIELD")
                         MDIFrame.lvwErrors.Items.Add(item)
 
-                    Case CSV_HEADER_ERRORS.HEADER_MISSING
+                    Case CSV_HEADER_ERRORS.MISSING_HEADER
                         item = New ListViewItem
                         item.SubItems(0).Text = GetRsc("ERR_CSV_MISSING_HEADER")
                         MDIFrame.lvwErrors.Items.Add(item)

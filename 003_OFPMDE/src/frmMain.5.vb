@@ -120,12 +120,12 @@ Partial Public Class frmMain
                 MDIFrame.ShowRightPane = False
             Else
                 Select Case ForType
-                    Case DOC_SQS, DOC_CSV
+                    Case SQS, CSV
                         ' A pane is turned back on only if the user has not switched it off. The
                         ' SQF branch and the default branch hide panes no matter what the user
                         ' chose.
                         If Not (UI.BottomPaneOffByUser) Then MDIFrame.ShowBottomPane = True
-                        If ForType = DOC_CSV Then
+                        If ForType = CSV Then
                             tpLabels.Text = GetRsc("FRM_R_TAB_LABELS_CSV")
                         Else
                             tpLabels.Text = GetRsc("FRM_R_TAB_LABELS")
@@ -134,16 +134,16 @@ Partial Public Class frmMain
                         .TabPages.Add(tpLabels)
 
                         If Not (UI.RightPaneOffByUser) Then MDIFrame.ShowRightPane = True
-                    Case DOC_SQF
+                    Case SQF
                         If Not (UI.BottomPaneOffByUser) Then MDIFrame.ShowBottomPane = True
                         MDIFrame.ShowRightPane = False
-                    Case DOC_EXT, DOC_CPP
+                    Case EXT, CPP
                         If Not (UI.BottomPaneOffByUser) Then MDIFrame.ShowBottomPane = True
                         .TabPages.Add(tpClasses)
                         .TabPages.Add(tpTemplates)
 
                         If Not (UI.RightPaneOffByUser) Then MDIFrame.ShowRightPane = True
-                    Case DOC_SQM
+                    Case SQM
                         If Not (UI.BottomPaneOffByUser) Then MDIFrame.ShowBottomPane = True
                         .TabPages.Add(tpClasses)
 
@@ -432,31 +432,31 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub mnuFileNewFileSQS_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuFileNewFileSQS.Click
-        FileOpenEmpty(DOC_SQS)
+        FileOpenEmpty(SQS)
         Docs(giCurDoc).Focus()
     End Sub
     Private Sub mnuFileNewFileSQF_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuFileNewFileSQF.Click
-        FileOpenEmpty(DOC_SQF)
+        FileOpenEmpty(SQF)
         Docs(giCurDoc).Focus()
     End Sub
     Private Sub mnuFileNewFileEXT_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuFileNewFileEXT.Click
-        FileOpenEmpty(DOC_EXT)
+        FileOpenEmpty(EXT)
         Docs(giCurDoc).Focus()
     End Sub
     Private Sub mnuFileNewFileCSV_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuFileNewFileCSV.Click
-        FileOpenEmpty(DOC_CSV)
+        FileOpenEmpty(CSV)
         Docs(giCurDoc).Focus()
     End Sub
     Private Sub mnuFileNewFileCPP_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuFileNewFileCPP.Click
-        FileOpenEmpty(DOC_CPP)
+        FileOpenEmpty(CPP)
         Docs(giCurDoc).Focus()
     End Sub
     Private Sub mnuFileNewFileHTM_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuFileNewFileHTM.Click
-        FileOpenEmpty(DOC_HTM)
+        FileOpenEmpty(HTM)
         Docs(giCurDoc).Focus()
     End Sub
     Private Sub mnuFileNewFileOTH_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuFileNewFileOTH.Click
-        FileOpenEmpty(DOC_OTH)
+        FileOpenEmpty(OTH)
         Docs(giCurDoc).Focus()
     End Sub
     Private Sub mnuFileNewFileInProj_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuFileNewFileInProj.Click

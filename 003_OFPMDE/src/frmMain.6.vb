@@ -15,13 +15,13 @@ Partial Public Class frmMain
 			
 			' A true IsAnyDocOpen result is relied on here to mean giCurDoc indexes a valid
 			' document.
-			If (Not Docs.Item(giCurDoc).RTB.CanUndo) Then
+			If (Not Docs(giCurDoc).RTB.CanUndo) Then
 				mnuEditUndo.Enabled = False
 			End If
-			If (Not Docs.Item(giCurDoc).RTB.CanRedo) Then
+			If (Not Docs(giCurDoc).RTB.CanRedo) Then
 				mnuEditRedo.Enabled = False
 			End If
-			If (Docs.Item(giCurDoc).RTB.SelectionLength = 0) Then
+			If (Docs(giCurDoc).RTB.SelectionLength = 0) Then
 				mnuEditCopy.Enabled = False
 				mnuEditCut.Enabled = False
 			End If
@@ -38,23 +38,23 @@ Partial Public Class frmMain
 	End Sub
 	
 	Private Sub mnuEditUndo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuEditUndo.Click
-		Docs.Item(giCurDoc).RTB.Undo()
+		Docs(giCurDoc).RTB.Undo()
 	End Sub
 	
 	Private Sub mnuEditRedo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuEditRedo.Click
-		Docs.Item(giCurDoc).RTB.Redo()
+		Docs(giCurDoc).RTB.Redo()
 	End Sub
 	
 	Private Sub mnuEditCopy_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuEditCopy.Click
-		Docs.Item(giCurDoc).RTB.Copy()
+		Docs(giCurDoc).RTB.Copy()
 	End Sub
 	
 	Private Sub mnuEditCut_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuEditCut.Click
-		Docs.Item(giCurDoc).RTB.Cut()
+		Docs(giCurDoc).RTB.Cut()
 	End Sub
 	
 	Private Sub mnuEditPaste_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuEditPaste.Click
-		Docs.Item(giCurDoc).RTB.Paste()
+		Docs(giCurDoc).RTB.Paste()
 	End Sub
 	
 	Private Sub mnuEdiClearClpbrd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuEdiClearClpbrd.Click
@@ -62,7 +62,7 @@ Partial Public Class frmMain
 	End Sub
 	
 	Private Sub mnuEditSelectAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuEditSelectAll.Click
-		Docs.Item(giCurDoc).RTB.SelectAll()
+		Docs(giCurDoc).RTB.SelectAll()
 	End Sub
 	
 	Private Sub mnuEditFindReplace_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuEditFindReplace.Click
@@ -206,12 +206,12 @@ Partial Public Class frmMain
 		Select Case tbb.Tag
 			
 			Case tbBtnFileNew.Tag
-				FileOpenEmpty(SHEditBox.DOC_TYPES.DT_SQF)
+				FileOpenEmpty(SHEditBox.DOC_TYPES.SQF)
 				' Errors while focusing are ignored, so the new document stays open even if it
 				' cannot take focus.
 				Try
-					Docs.Item(giCurDoc).Focus()
-					Docs.Item(giCurDoc).RTB.Focus()
+					Docs(giCurDoc).Focus()
+					Docs(giCurDoc).RTB.Focus()
 				Catch ex As Exception
 				End Try
 				Exit Sub
@@ -239,11 +239,11 @@ Partial Public Class frmMain
 			Case tbBtnCopy.Tag
 				' Copy and Paste from the toolbar do not check IsAnyDocOpen the way the Edit menu
 				' does.
-				Docs.Item(giCurDoc).RTB.Copy()
+				Docs(giCurDoc).RTB.Copy()
 				Exit Sub
 				
 			Case tbBtnPaste.Tag
-				Docs.Item(giCurDoc).RTB.Paste()
+				Docs(giCurDoc).RTB.Paste()
 				Exit Sub
 				
 			Case tbBtnFind.Tag
@@ -293,7 +293,7 @@ Partial Public Class frmMain
 		' The Tag holds a line number. If nothing is selected, Item(0) throws and On Error Resume
 		' Next moves on to focusing the editor.
 		Docs(giCurDoc).RTB.GetFirstCharIndexOfLine(lvwLabels.SelectedItems.Item(0).Tag, True)
-		Docs.Item(giCurDoc).RTB.Focus()
+		Docs(giCurDoc).RTB.Focus()
 		
 	End Sub
 	
@@ -304,8 +304,8 @@ Partial Public Class frmMain
 		nodX = tvwStruct.SelectedNode
 		
 		' Each structure node's Tag holds a character offset into the current document.
-		Docs.Item(giCurDoc).RTB.SelectionStart = nodX.Tag
-		Docs.Item(giCurDoc).RTB.Focus()
+		Docs(giCurDoc).RTB.SelectionStart = nodX.Tag
+		Docs(giCurDoc).RTB.Focus()
 		
 		nodX = Nothing
 		
@@ -344,11 +344,11 @@ Partial Public Class frmMain
 		' define. For example, node "MAX" with Tag "10" inserts "#define MAX", a tab, "10" and a
 		' new line.
 		If nodX.Nodes.Count = 0 Then
-			Docs.Item(giCurDoc).RTB.SelectedText = "#define " & nodX.Text & Chr(9) & nodX.Tag
-			Docs.Item(giCurDoc).RTB.SelectedText = vbNewLine
+			Docs(giCurDoc).RTB.SelectedText = "#define " & nodX.Text & Chr(9) & nodX.Tag
+			Docs(giCurDoc).RTB.SelectedText = vbNewLine
 		End If
 		
-		Docs.Item(giCurDoc).RTB.Focus()
+		Docs(giCurDoc).RTB.Focus()
 		
 		nodX = Nothing
 	End Sub
@@ -385,13 +385,13 @@ Partial Public Class frmMain
 		On Error Resume Next
 		
 		' Type of document
-		Select Case Docs.Item(giCurDoc).RTB.m_DocType
-			Case SHEditBox.DOC_TYPES.DT_SQF  ' For SQF select line
-				Docs.Item(giCurDoc).RTB.GetFirstCharIndexOfLine(lvwErrors.SelectedItems.Item(0).Tag, True)
-			Case SHEditBox.DOC_TYPES.DT_SQS, SHEditBox.DOC_TYPES.DT_CPP, SHEditBox.DOC_TYPES.DT_HPP  ' select line at a specific position
-				Docs.Item(giCurDoc).RTB.SelectionStart = lvwErrors.SelectedItems.Item(0).Tag
+		Select Case Docs(giCurDoc).RTB.m_DocType
+			Case SHEditBox.DOC_TYPES.SQF  ' For SQF select line
+				Docs(giCurDoc).RTB.GetFirstCharIndexOfLine(lvwErrors.SelectedItems.Item(0).Tag, True)
+			Case SHEditBox.DOC_TYPES.SQS, SHEditBox.DOC_TYPES.CPP, SHEditBox.DOC_TYPES.HPP  ' select line at a specific position
+				Docs(giCurDoc).RTB.SelectionStart = lvwErrors.SelectedItems.Item(0).Tag
 		End Select
-		Docs.Item(giCurDoc).RTB.Focus()
+		Docs(giCurDoc).RTB.Focus()
 		
 	End Sub
 	
@@ -463,7 +463,7 @@ Partial Public Class frmMain
 				' A file already open in the editor cannot be opened again. It shows a check mark
 				' only if the editor handles its type.
 				If Not IsFileOpened(sPath, -1) Then
-					If types = SHEditBox.DOC_TYPES.DT_UNKNOWN Then
+					If types = SHEditBox.DOC_TYPES.UNKNOWN Then
 						If IsExternalyHandledFile(fiTmp.Extension) Then
 							mnucProjsOpen.Enabled = True
 						Else
@@ -475,7 +475,7 @@ Partial Public Class frmMain
 					mnucProjsOpen.Checked = False
 				Else
 					mnucProjsOpen.Enabled = False
-					If types <> SHEditBox.DOC_TYPES.DT_UNKNOWN Then
+					If types <> SHEditBox.DOC_TYPES.UNKNOWN Then
 						mnucProjsOpen.Checked = True
 					Else
 						mnucProjsOpen.Checked = False
@@ -578,7 +578,7 @@ Partial Public Class frmMain
 			OpenExternalyHandledFile(fi)
 		Else
 			FileOpen(fi.FullName, True)
-			Docs.Item(giCurDoc).Focus()
+			Docs(giCurDoc).Focus()
 		End If
 	End Sub
 	

@@ -6,6 +6,12 @@ Imports System.Text
 Partial Public Class frmMain
 	Inherits System.Windows.Forms.Form
 	
+	' Image indexes of ilTVWProj used by the structure tree's nodes.
+	Private Enum eTreeViewIcons
+		Folder = 2
+		Class_Renamed = 16
+	End Enum
+	
 	'Handles open file
 
 	Private Sub StructGotoParentClassNode(ByVal node As TreeNode)

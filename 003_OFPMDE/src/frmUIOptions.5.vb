@@ -102,7 +102,7 @@ Partial Public Class frmUIOptions
             Case pnlCC.Name
                 m_CurPanel = pnlCC
 
-                ' All dependent casing controls are enabled first. Only the NOCASING case
+                ' All dependent casing controls are enabled first. Only the NEVER case
                 ' disables them again below.
                 Dim arrCASINGControls() As Control = {rbCasingNormal, rbCasingNoQuotes, rbCasingAlways, _
                                                       chkFirstCHar, rbSignfHandlConvert, rbSignfHandlCheck}
@@ -111,7 +111,7 @@ Partial Public Class frmUIOptions
                 Next
                 chkUnderlineIncorrect.Checked = m_TmpUI.UnderlineIncorrectCode
                 Select Case m_TmpUI.KwdCasing
-                    Case KWD_CASING_TYPES.NOCASING
+                    Case KWD_CASING_TYPES.NEVER
                         chkCasing.Checked = False
                         rbCasingNormal.Checked = False
                         rbCasingNoQuotes.Checked = False
@@ -122,7 +122,7 @@ Partial Public Class frmUIOptions
                         For Each ctrl As Control In arrCASINGControls
                             ctrl.Enabled = False
                         Next
-                    Case KWD_CASING_TYPES.CASING_NORMAL
+                    Case KWD_CASING_TYPES.NORMAL
                         ' Setting chkCasing.Checked raises chkCasing_CheckedChanged, which
                         ' calls SwitchPanel again. The nested pass assigns the same values, so
                         ' no further change events fire and the recursion stops.
@@ -132,26 +132,26 @@ Partial Public Class frmUIOptions
                         rbCasingAlways.Checked = False
                         chkFirstCHar.Checked = m_TmpUI.KwdFirstCharUpper
                         ' Exactly one of the two radio buttons is checked when
-                        ' KwdSignfHandling is CONVERT or CHECK. Any other value leaves both
+                        ' KwdSignfHandling is CONVERT_TO_LOWER or CHECK_LOWER. Any other value leaves both
                         ' unchecked.
-                        rbSignfHandlConvert.Checked = CBool(IIf(m_TmpUI.KwdSignfHandling = SHEditBox.SIGNIFICANT_KWD_HANDLING.CONVERT, True, False))
-                        rbSignfHandlCheck.Checked = CBool(IIf(m_TmpUI.KwdSignfHandling = SHEditBox.SIGNIFICANT_KWD_HANDLING.CHECK, True, False))
-                    Case KWD_CASING_TYPES.CASING_NO_QUOTES
+                        rbSignfHandlConvert.Checked = CBool(IIf(m_TmpUI.KwdSignfHandling = SHEditBox.SIGNIFICANT_KWD_HANDLING.CONVERT_TO_LOWER, True, False))
+                        rbSignfHandlCheck.Checked = CBool(IIf(m_TmpUI.KwdSignfHandling = SHEditBox.SIGNIFICANT_KWD_HANDLING.CHECK_LOWER, True, False))
+                    Case KWD_CASING_TYPES.QUOTES
                         chkCasing.Checked = True
                         rbCasingNormal.Checked = False
                         rbCasingNoQuotes.Checked = True
                         rbCasingAlways.Checked = False
                         chkFirstCHar.Checked = m_TmpUI.KwdFirstCharUpper
-                        rbSignfHandlConvert.Checked = CBool(IIf(m_TmpUI.KwdSignfHandling = SHEditBox.SIGNIFICANT_KWD_HANDLING.CONVERT, True, False))
-                        rbSignfHandlCheck.Checked = CBool(IIf(m_TmpUI.KwdSignfHandling = SHEditBox.SIGNIFICANT_KWD_HANDLING.CHECK, True, False))
-                    Case KWD_CASING_TYPES.CASING_ALWAYS
+                        rbSignfHandlConvert.Checked = CBool(IIf(m_TmpUI.KwdSignfHandling = SHEditBox.SIGNIFICANT_KWD_HANDLING.CONVERT_TO_LOWER, True, False))
+                        rbSignfHandlCheck.Checked = CBool(IIf(m_TmpUI.KwdSignfHandling = SHEditBox.SIGNIFICANT_KWD_HANDLING.CHECK_LOWER, True, False))
+                    Case KWD_CASING_TYPES.ALWAYS
                         chkCasing.Checked = True
                         rbCasingNormal.Checked = False
                         rbCasingNoQuotes.Checked = False
                         rbCasingAlways.Checked = True
                         chkFirstCHar.Checked = m_TmpUI.KwdFirstCharUpper
-                        rbSignfHandlConvert.Checked = CBool(IIf(m_TmpUI.KwdSignfHandling = SHEditBox.SIGNIFICANT_KWD_HANDLING.CONVERT, True, False))
-                        rbSignfHandlCheck.Checked = CBool(IIf(m_TmpUI.KwdSignfHandling = SHEditBox.SIGNIFICANT_KWD_HANDLING.CHECK, True, False))
+                        rbSignfHandlConvert.Checked = CBool(IIf(m_TmpUI.KwdSignfHandling = SHEditBox.SIGNIFICANT_KWD_HANDLING.CONVERT_TO_LOWER, True, False))
+                        rbSignfHandlCheck.Checked = CBool(IIf(m_TmpUI.KwdSignfHandling = SHEditBox.SIGNIFICANT_KWD_HANDLING.CHECK_LOWER, True, False))
                 End Select
             Case pnlQKM.Name
                 m_CurPanel = pnlQKM
@@ -260,9 +260,9 @@ Partial Public Class frmUIOptions
                 m_TmpUI.SHCommentsOnly = False
             Case pnlCC.Name
                 m_TmpUI.UnderlineIncorrectCode = True
-                m_TmpUI.KwdCasing = KWD_CASING_TYPES.CASING_NORMAL
+                m_TmpUI.KwdCasing = KWD_CASING_TYPES.NORMAL
                 m_TmpUI.KwdFirstCharUpper = True
-                m_TmpUI.KwdSignfHandling = SHEditBox.SIGNIFICANT_KWD_HANDLING.CONVERT
+                m_TmpUI.KwdSignfHandling = SHEditBox.SIGNIFICANT_KWD_HANDLING.CONVERT_TO_LOWER
             Case pnlQKM.Name
                 m_TmpUI.QKMStyle = QKM_STYLES.TWOCHARS
                 m_TmpUI.QKMShowInQuotes = False
@@ -385,18 +385,18 @@ Partial Public Class frmUIOptions
 
         'User wants to deassociate EXT file type
         If m_SysFileAssoc.EXT = True And m_FormFileAssoc.EXT = False Then
-            UI.DeassociateFileType(GetExtFromType(DOC_TYPES.C_EXT), False)
+            UI.DeassociateFileType(GetExtFromType(DOC_TYPES.EXT), False)
         ElseIf m_SysFileAssoc.EXT = False And m_FormFileAssoc.EXT = True Then
             'User wants to associate EXT file type
-            UI.AssociateFileType(GetExtFromType(DOC_TYPES.C_EXT), False)
+            UI.AssociateFileType(GetExtFromType(DOC_TYPES.EXT), False)
         End If
 
         'User wants to deassociate CSV file type
         If m_SysFileAssoc.CSV = True And m_FormFileAssoc.CSV = False Then
-            UI.DeassociateFileType(GetExtFromType(DOC_TYPES.C_CSV), False)
+            UI.DeassociateFileType(GetExtFromType(DOC_TYPES.CSV), False)
         ElseIf m_SysFileAssoc.CSV = False And m_FormFileAssoc.CSV = True Then
             'User wants to associate CSV file type
-            UI.AssociateFileType(GetExtFromType(DOC_TYPES.C_CSV), False)
+            UI.AssociateFileType(GetExtFromType(DOC_TYPES.CSV), False)
         End If
 
         'User wants to deassociate CPP file type
@@ -646,17 +646,17 @@ Partial Public Class frmUIOptions
     End Sub
 
     Private Sub chkCasing_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkCasing.CheckedChanged
-        ' Unchecking selects NOCASING. Checking always selects CASING_NORMAL, whatever style
+        ' Unchecking selects NEVER. Checking always selects NORMAL, whatever style
         ' was chosen before. SwitchPanel then enables or disables the dependent controls to
         ' match.
-        m_TmpUI.KwdCasing = CType(IIf(Not DirectCast(sender, CheckBox).Checked, KWD_CASING_TYPES.NOCASING, KWD_CASING_TYPES.CASING_NORMAL), KWD_CASING_TYPES)
+        m_TmpUI.KwdCasing = CType(IIf(Not DirectCast(sender, CheckBox).Checked, KWD_CASING_TYPES.NEVER, KWD_CASING_TYPES.NORMAL), KWD_CASING_TYPES)
         SwitchPanel()
 
     End Sub
 
     Private Sub rbCasingNormal_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles rbCasingNormal.CheckedChanged
         If DirectCast(sender, RadioButton).Checked Then
-            m_TmpUI.KwdCasing = KWD_CASING_TYPES.CASING_NORMAL
+            m_TmpUI.KwdCasing = KWD_CASING_TYPES.NORMAL
         End If
     End Sub
 #End Region

@@ -11,10 +11,10 @@ Partial Public Class frmUIOptions
     Private Sub rbCasingNoQuotes_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles rbCasingNoQuotes.CheckedChanged
         ' CheckedChanged fires on the button being cleared as well as the one being set. The
         ' Checked test lets only the newly chosen button write the value.
-        If CType(sender, RadioButton).Checked Then m_TmpUI.KwdCasing = SHEditBox.KWD_CASING_TYPES.WO_QUOTES
+        If CType(sender, RadioButton).Checked Then m_TmpUI.KwdCasing = SHEditBox.KWD_CASING_TYPES.QUOTES
     End Sub
     Private Sub rbCasingAlways_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles rbCasingAlways.CheckedChanged
-        If CType(sender, RadioButton).Checked Then m_TmpUI.KwdCasing = SHEditBox.KWD_CASING_TYPES.BOTH
+        If CType(sender, RadioButton).Checked Then m_TmpUI.KwdCasing = SHEditBox.KWD_CASING_TYPES.ALWAYS
     End Sub
     Private Sub chkFirstCHar_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkFirstCHar.CheckedChanged
         ' This box and chkFirstChar1 write the same KwdFirstCharUpper property, so whichever
@@ -26,10 +26,10 @@ Partial Public Class frmUIOptions
 
 #Region " UI - GENERAL - Significant Keywords"
     Private Sub rbSignfHandlConvert_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles rbSignfHandlConvert.CheckedChanged
-        If CType(sender, RadioButton).Checked Then m_TmpUI.KwdSignfHandling = SHEditBox.SIGNIFICANT_KWD_HANDLING.CONVERT
+        If CType(sender, RadioButton).Checked Then m_TmpUI.KwdSignfHandling = SHEditBox.SIGNIFICANT_KWD_HANDLING.CONVERT_TO_LOWER
     End Sub
     Private Sub rbSignfHandlCheck_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles rbSignfHandlCheck.CheckedChanged
-        If CType(sender, RadioButton).Checked Then m_TmpUI.KwdSignfHandling = SHEditBox.SIGNIFICANT_KWD_HANDLING.CHECK
+        If CType(sender, RadioButton).Checked Then m_TmpUI.KwdSignfHandling = SHEditBox.SIGNIFICANT_KWD_HANDLING.CHECK_LOWER
     End Sub
 #End Region
 

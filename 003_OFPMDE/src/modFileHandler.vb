@@ -21,7 +21,7 @@ Module modFileHandler
             Select Case enmDocType
                 Case SHEditBox.DOC_TYPES.SQF, SHEditBox.DOC_TYPES.SQS, _
                      SHEditBox.DOC_TYPES.FSM, SHEditBox.DOC_TYPES.HPP, _
-                     SHEditBox.DOC_TYPES.INI, SHEditBox.DOC_TYPES.HTML, _
+                     SHEditBox.DOC_TYPES.INI, SHEditBox.DOC_TYPES.HTM, _
                      SHEditBox.DOC_TYPES.CPP
 
                     ' HPP files may still get a header template, but no code info.
@@ -106,13 +106,13 @@ Module modFileHandler
         UI.LastOpenFilePath = CStr(fInfo.DirectoryName)
 
         If fInfo.Extension.Length = 0 Then
-            enmDocType = SHEditBox.DOC_TYPES.NONE
+            enmDocType = SHEditBox.DOC_TYPES.UNKNOWN
         Else
             ' Extension includes the leading dot, so ".sqf" becomes "sqf" before the type lookup.
             enmDocType = GetTypeFromExt(Right(fInfo.Extension, fInfo.Extension.Length - 1))
         End If
 
-        If enmDocType = SHEditBox.DOC_TYPES.NONE Then
+        If enmDocType = SHEditBox.DOC_TYPES.UNKNOWN Then
             If bShowWarningMsg Then
                 MsgBox(FormatMsg(GetRsc("ERR_FILE_UNSUPPORTED") & "*" & fInfo.Extension.ToUpper()), MsgBoxStyle.Exclamation, GetRsc("APP_TITLE_SHORT"))
             End If
@@ -135,7 +135,7 @@ Module modFileHandler
                 ' HPP is left out, so opened HPP files never get code info.
                 Case SHEditBox.DOC_TYPES.SQF, SHEditBox.DOC_TYPES.SQS, _
                      SHEditBox.DOC_TYPES.FSM, SHEditBox.DOC_TYPES.INI, _
-                     SHEditBox.DOC_TYPES.CPP, SHEditBox.DOC_TYPES.HTML
+                     SHEditBox.DOC_TYPES.CPP, SHEditBox.DOC_TYPES.HTM
                     .HasCodeInfo = True
 
             End Select

@@ -46,25 +46,25 @@ Module modGlb
     End Function
 
     Public Function GetTypeFromExt(ByVal sExtension As String) As DOC_TYPES
-        ' Dots are removed and case is ignored, so ".sqs" and "SQS" both give MDE_SQS.
+        ' Dots are removed and case is ignored, so ".sqs" and "SQS" both give SQS.
         sExtension = sExtension.Replace(".", String.Empty)
         Select Case sExtension.ToUpper
             Case "SQS" 'OK
-                Return DOC_TYPES.MDE_SQS
+                Return DOC_TYPES.SQS
             Case "SQF" 'OK
-                Return DOC_TYPES.MDE_SQF
+                Return DOC_TYPES.SQF
             Case "EXT" 'OK
-                Return DOC_TYPES.MDE_EXT
+                Return DOC_TYPES.EXT
             Case "CSV" 'OK
-                Return DOC_TYPES.MDE_CSV
+                Return DOC_TYPES.CSV
             Case "SQM"
-                Return DOC_TYPES.MDE_SQM
+                Return DOC_TYPES.SQM
             Case "HTM", "HTML"
-                Return DOC_TYPES.HTML
+                Return DOC_TYPES.HTM
             Case "TXT"
-                Return DOC_TYPES.TEXT
+                Return DOC_TYPES.TXT
             Case "CPP"
-                Return DOC_TYPES.MDE_CPP
+                Return DOC_TYPES.CPP
             Case Else
                 Return DOC_TYPES.UNKNOWN
         End Select
@@ -72,22 +72,22 @@ Module modGlb
 
     Public Function GetExtFromType(ByVal DocType As DOC_TYPES) As String
         Select Case DocType
-            Case DOC_TYPES.MDE_SQS
+            Case DOC_TYPES.SQS
                 Return "SQS"
-            Case DOC_TYPES.MDE_SQF
+            Case DOC_TYPES.SQF
                 Return "SQF"
-            Case DOC_TYPES.MDE_EXT
+            Case DOC_TYPES.EXT
                 Return "EXT"
-            Case DOC_TYPES.MDE_CSV
+            Case DOC_TYPES.CSV
                 Return "CSV"
-            Case DOC_TYPES.MDE_SQM
+            Case DOC_TYPES.SQM
                 Return "SQM"
-            Case DOC_TYPES.HTML
+            Case DOC_TYPES.HTM
                 ' HTML documents get "HTM", so "html" does not round-trip.
                 Return "HTM"
-            Case DOC_TYPES.TEXT
+            Case DOC_TYPES.TXT
                 Return "TXT"
-            Case DOC_TYPES.MDE_CPP
+            Case DOC_TYPES.CPP
                 Return "CPP"
             Case Else
                 Return "*"

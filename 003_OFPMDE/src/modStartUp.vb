@@ -126,24 +126,24 @@ Module modStartUp
         If CmdLineArgs Is Nothing OrElse CmdLineArgs.GetUpperBound(0) = -1 Then
             Select Case UI.FileOnStartup
                 Case CUIProperties.STARTUP_FILE.SQS
-                    FileOpenEmpty(DOC_TYPES.MDE_SQS)
+                    FileOpenEmpty(DOC_TYPES.SQS)
                 Case CUIProperties.STARTUP_FILE.SQF
-                    FileOpenEmpty(DOC_TYPES.MDE_SQF)
+                    FileOpenEmpty(DOC_TYPES.SQF)
                 Case CUIProperties.STARTUP_FILE.EXT
-                    FileOpenEmpty(DOC_TYPES.MDE_EXT)
+                    FileOpenEmpty(DOC_TYPES.EXT)
                 Case CUIProperties.STARTUP_FILE.CSV
-                    FileOpenEmpty(DOC_TYPES.MDE_CSV)
+                    FileOpenEmpty(DOC_TYPES.CSV)
                 Case CUIProperties.STARTUP_FILE.CPP
-                    FileOpenEmpty(DOC_TYPES.MDE_CPP)
+                    FileOpenEmpty(DOC_TYPES.CPP)
                 Case CUIProperties.STARTUP_FILE.NOFILE
-                    FileOpenEmpty(DOC_TYPES.TEXT)
+                    FileOpenEmpty(DOC_TYPES.TXT)
                     gbCloseFileOnStartup = True
                 Case CUIProperties.STARTUP_FILE.RECENTFILE
                     If Not UI.RecentFiles Is Nothing Then
                         If Not FileOpen(UI.RecentFiles(0).Text, False) Then
                             ' The recent file could not be opened, so an empty document of its
                             ' type is opened instead. For example, "D:\m\init.sqs" gives "sqs" and
-                            ' MDE_SQS. With no dot, the whole path is passed on and gives UNKNOWN.
+                            ' SQS. With no dot, the whole path is passed on and gives UNKNOWN.
                             Dim sExt As String = UI.RecentFiles(0).Text
                             sExt = sExt.Substring(sExt.LastIndexOf("."c) + 1)
                             FileOpenEmpty(GetTypeFromExt(sExt))

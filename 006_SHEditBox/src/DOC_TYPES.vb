@@ -11,4 +11,13 @@ Public Enum DOC_TYPES As Short
     HTM
     TXT
     CPP
+    H
+    HPP
+    INI
+    PKT
+    FSM
+    CNF
+    FILE
+    BINARY
+    OTH
 End Enum
