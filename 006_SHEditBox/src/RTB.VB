@@ -1119,7 +1119,7 @@ exit_sub:
         Dim gtlx As GETTEXTLENGTHEX
         If bUseCrLf Then
             gtlx.flags = GTL_USECRLF
-            gtlx.codePage = CType(Enc.CodePage, Short)
+            gtlx.codePage = CType(Enc.WindowsCodePage, Short)
             Return CInt(SendMessage(Handle, EM_GETTEXTLENGTHEX, gtlx, 0) / 2)
         Else
             gtlx.flags = GTL_DEFAULT
@@ -1391,7 +1391,7 @@ exit_sub:
     End Sub
 
     Protected Overrides Sub OnForeColorChanged(ByVal e As System.EventArgs)
-        m_DocColors.Text = ForeColor
+        If m_DocColors IsNot Nothing Then m_DocColors.Text = ForeColor
         MyBase.OnForeColorChanged(e)
     End Sub
 

@@ -205,7 +205,7 @@ Public Class LocaleFonts
                 LogFont.lfWidth = 0
             End If
             hFont = New IntPtr(API.CreateFontIndirect(LogFont))
-            Return (Drawing.Font.FromHfont(hFont))
+            Return New Drawing.Font(LogFont.lfFaceName, Math.Abs(LogFont.lfHeight), GraphicsUnit.Pixel) ' Mono's FromHfont fails
         End If
     End Function
 
@@ -225,7 +225,7 @@ Public Class LocaleFonts
                 LogFont.lfWidth = 0
             End If
             hFont = New IntPtr(API.CreateFontIndirect(LogFont))
-            Return (Drawing.Font.FromHfont(hFont))
+            Return New Drawing.Font(LogFont.lfFaceName, Math.Abs(LogFont.lfHeight), GraphicsUnit.Pixel) ' Mono's FromHfont fails
         End If
     End Function
 
@@ -250,7 +250,7 @@ Public Class LocaleFonts
                     LogFont.lfWidth = 0
                 End If
                 hFont = New IntPtr(API.CreateFontIndirect(LogFont))
-                Return (Drawing.Font.FromHfont(hFont))
+                Return New Drawing.Font(LogFont.lfFaceName, Math.Abs(LogFont.lfHeight), GraphicsUnit.Pixel) ' Mono's FromHfont fails
             End If
         End If
         Return Nothing
