@@ -635,7 +635,7 @@ Public NotInheritable Class RTB
         Const SLC As Byte = 13
         Dim Rg As CHARRANGE = GetLineRange(iPos)
 
-        For i = Rg.cpMin To Rg.cpMax
+        For i = Rg.cpMin To Rg.cpMax - 1
             If m_CharBytes(i) > 32 Then
                 If m_CharBytes(i) = 35 Then Return True
                 Exit For
@@ -654,7 +654,7 @@ Public NotInheritable Class RTB
 
         If IsPosInComment(iPos) Then Exit Function
 
-        For i = Ri.cpMin To Ri.cpMax
+        For i = Ri.cpMin To Ri.cpMax - 1
             If m_CharBytes(i) > 32 Then
                 z = Array.IndexOf(m_CharBytes, QC, i, Ri.cpMax - i)
                 If z = -1 Then

@@ -100,16 +100,16 @@ Public Class Windows
                 Return New IntPtr(n)
             Case 1121 'EM_SETTEXTEX: ST_SELECTION replaces the selection, else the whole text
                 Dim flags As Integer = Marshal.ReadInt32(wParam)
-                If (flags And 2) = 2 Then box.SelectedText = FromAnsi(lParam) Else box.Text = FromAnsi(lParam)
+                If (flags And 2) = 2 Then ReplaceSel(box, FromAnsi(lParam)) Else box.Text = FromAnsi(lParam)
                 If (flags And 1) = 0 Then box.ClearUndo()
                 Return New IntPtr(1)
-            Case 194 'EM_REPLACESEL
-                box.SelectedText = FromAnsi(lParam)
+            Case 194 'EM_REPLACESEL: wParam 0 cannot be undone
+                ReplaceSel(box, FromAnsi(lParam))
                 If w = 0 Then box.ClearUndo()
             Case 1087 'EM_HIDESELECTION
                 Internal(box, "ShowSelection", BindingFlags.SetProperty, w = 0)
             Case 1112 'EM_STOPGROUPTYPING: typing after this is a new undo step
-                Dim undo As Object = Internal(Internal(box, "Document", BindingFlags.GetProperty), "undo", BindingFlags.GetField)
+                Dim undo As Object = UndoOf(box)
                 If Internal(undo, "UndoActionName", BindingFlags.GetProperty) = "Typing" Then
                     Internal(undo, "BeginUserAction", BindingFlags.InvokeMethod, "Unknown")
                     Internal(undo, "EndUserAction", BindingFlags.InvokeMethod)
@@ -145,6 +145,17 @@ Public Class Windows
         End Select
         Return IntPtr.Zero
     End Function
+
+    Private Shared Function UndoOf(ByVal box As TextBoxBase) As Object
+        Return Internal(Internal(box, "Document", BindingFlags.GetProperty), "undo", BindingFlags.GetField)
+    End Function
+
+    ''' <summary>Replaces the selection as one undo step, which a rich edit control names Unknown.</summary>
+    Private Shared Sub ReplaceSel(ByVal box As TextBoxBase, ByVal text As String)
+        Internal(UndoOf(box), "BeginUserAction", BindingFlags.InvokeMethod, "Unknown")
+        box.SelectedText = text
+        Internal(UndoOf(box), "EndUserAction", BindingFlags.InvokeMethod)
+    End Sub
 
     Private Shared Function FindNode(ByVal nodes As TreeNodeCollection, ByVal handle As IntPtr) As TreeNode
         For Each node As TreeNode In nodes
