@@ -635,7 +635,7 @@ Public NotInheritable Class RTB
         Const SLC As Byte = 13
         Dim Rg As CHARRANGE = GetLineRange(iPos)
 
-        For i = Rg.cpMin To Rg.cpMax
+        For i = Rg.cpMin To Rg.cpMax - 1
             If m_CharBytes(i) > 32 Then
                 If m_CharBytes(i) = 35 Then Return True
                 Exit For
@@ -654,7 +654,7 @@ Public NotInheritable Class RTB
 
         If IsPosInComment(iPos) Then Exit Function
 
-        For i = Ri.cpMin To Ri.cpMax
+        For i = Ri.cpMin To Ri.cpMax - 1
             If m_CharBytes(i) > 32 Then
                 z = Array.IndexOf(m_CharBytes, QC, i, Ri.cpMax - i)
                 If z = -1 Then
@@ -1134,7 +1134,7 @@ exit_sub:
         Dim gtlx As GETTEXTLENGTHEX
         If bUseCrLf Then
             gtlx.flags = GTL_USECRLF
-            gtlx.codePage = CType(Enc.CodePage, Short)
+            gtlx.codePage = CType(Enc.WindowsCodePage, Short)
             Return CInt(SendMessage(Handle, EM_GETTEXTLENGTHEX, gtlx, 0) / 2)
         Else
             gtlx.flags = GTL_DEFAULT
@@ -1406,7 +1406,8 @@ exit_sub:
     End Sub
 
     Protected Overrides Sub OnForeColorChanged(ByVal e As System.EventArgs)
-        m_DocColors.Text = ForeColor
+        ' Mono's RichTextBox sets ForeColor in its constructor, before m_DocColors exists; New sets it again.
+        If Not m_DocColors Is Nothing Then m_DocColors.Text = ForeColor
         MyBase.OnForeColorChanged(e)
     End Sub
 
