@@ -22,7 +22,10 @@ Public Class StartUpTests
 
     <Fact>
     Public Sub ShippedFiles_LoadKeywordsMacrosAndCommandHelp()
-        Assert.True(LoadDictionaries(CStr(Field("LDF_FILE").GetValue(Nothing))))
+        ' The shipped files are copied beside this assembly, as beside OFPMDE.exe.
+        Dim sDir As String = Path.GetDirectoryName(GetType(StartUpTests).Assembly.Location)
+        Field("COMREF_FILE").SetValue(Nothing, Path.Combine(sDir, "Help", "ComRef", "Data", "comref.xml"))
+        Assert.True(LoadDictionaries(Path.Combine(sDir, "Data", "kwddef.ldf")))
 
         Assert.True(CType(Field("KwdDictSQS").GetValue(Nothing), Scripting.DictionaryClass).Exists("SETDAMMAGE"))
         Assert.True(CType(Field("KwdDictEXT").GetValue(Nothing), Scripting.DictionaryClass).Exists("RESPAWNDELAY"))
@@ -30,7 +33,8 @@ Public Class StartUpTests
         Dim macros As TreeNode = CType(Field("MacrosNode").GetValue(Nothing), TreeNode)
         Assert.Equal("EXT constants", macros.Nodes(0).Text)
         Assert.Equal("CPP constants", macros.Nodes(1).Text)
-        Assert.Equal("2", macros.Nodes(1).Nodes("public").Tag)
+        Assert.Equal("public", macros.Nodes(1).Nodes(2).Text)
+        Assert.Equal("2", macros.Nodes(1).Nodes(2).Tag)
         Dim cmds As Object = Field("BisCmds").GetValue(Nothing)
         Assert.True(CBool(cmds.CommandExists("hint")))
         Assert.Equal("player setDammage 0.5", CStr(cmds.Item("setDammage").example))
