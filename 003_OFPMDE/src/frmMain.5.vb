@@ -336,8 +336,10 @@ Partial Public Class frmMain
             gbCloseFileOnStartup = False
         Else
             System.Windows.Forms.Application.DoEvents()
-            ' If no document exists at giCurDoc, the focus calls fail and loading just ends.
+            ' If no document exists at giCurDoc, the focus calls fail and loading just ends. Show again
+            ' makes visible a document that was shown before the frame (Mono keeps it hidden).
             Try
+                Docs(giCurDoc).Show()
                 Docs(giCurDoc).Focus()
                 Docs(giCurDoc).RTB.Focus()
             Catch exc As System.Exception
