@@ -414,10 +414,10 @@ Public Class CHtmlHelp
 
     Public Sub CloseAllUsedWindows()
 
-        ' A new IntPtr is zero. HH_CLOSE_ALL uses no file or data, so a zero handle, Nothing and 0
-        ' are passed.
+        ' A new IntPtr is zero. HH_CLOSE_ALL uses no file or data, so a zero handle, an empty string
+        ' (Mono's marshalling fails on Nothing here) and 0 are passed.
         Dim parentTempHwnd As New IntPtr
-        Dim unuseable As String = Nothing
+        Dim unuseable As String = ""
         HtmlHelp(parentTempHwnd, unuseable, HH_CLOSE_ALL, 0)
 
     End Sub

@@ -168,12 +168,12 @@ Public Class Windows
 
     ''' <summary>CFM_ masks and CFE_ effects: bold 1, italic 2, underline 4, strikeout 8, colour (CFE_AUTOCOLOR), face, size in twips.</summary>
     Private Shared Function CharFormat(ByVal box As RichTextBox, ByVal bSet As Boolean, ByVal bSelection As Boolean, ByVal cf As IntPtr) As Integer
-        Const CFM_COLOR As Integer = &H40000000, CFM_FACE As Integer = &H20000000, CFM_SIZE As Integer = &H80000000, CFM_WEIGHT As Integer = &H400000
+        Const CFM_COLOR As Integer = &H40000000, CFM_FACE As Integer = &H20000000, CFM_SIZE As Integer = &H80000000
         Dim f As Font = If(bSelection AndAlso box.SelectionFont IsNot Nothing, box.SelectionFont, box.Font)
         Dim col As Color = If(bSelection, box.SelectionColor, box.ForeColor)
         Dim effects As Integer = f.Style And 15
         If Not bSet Then
-            Marshal.WriteInt32(cf, 4, 15 Or CFM_COLOR Or CFM_FACE Or CFM_SIZE Or CFM_WEIGHT)
+            Marshal.WriteInt32(cf, 4, 15 Or CFM_COLOR Or CFM_FACE Or CFM_SIZE)
             Marshal.WriteInt32(cf, 8, effects Or If(col = SystemColors.WindowText, CFM_COLOR, 0))
             Marshal.WriteInt32(cf, 12, CInt(f.SizeInPoints * 20))
             Marshal.WriteInt32(cf, 20, ColorTranslator.ToWin32(col))
@@ -181,10 +181,9 @@ Public Class Windows
             Dim face() As Byte = Enc.GetBytes(f.Name & vbNullChar)
             Marshal.Copy(face, 0, cf + 26, Math.Min(face.Length, 32))
             Marshal.WriteInt16(cf, 58, CShort(If(f.Bold, 700, 400)))
-            Return 15 Or CFM_COLOR Or CFM_FACE Or CFM_SIZE Or CFM_WEIGHT
+            Return 15 Or CFM_COLOR Or CFM_FACE Or CFM_SIZE
         End If
         Dim mask As Integer = Marshal.ReadInt32(cf, 4), bits As Integer = Marshal.ReadInt32(cf, 8)
-        If (mask And CFM_WEIGHT) <> 0 Then mask = mask Or 1 : bits = (bits And Not 1) Or If(Marshal.ReadInt16(cf, 58) >= 600, 1, 0)
         effects = (effects And Not (mask And 15)) Or (bits And mask And 15)
         Dim face2 As String = If((mask And CFM_FACE) <> 0, Marshal.PtrToStringAnsi(cf + 26), f.Name)
         Dim size As Single = If((mask And CFM_SIZE) <> 0, Marshal.ReadInt32(cf, 12) / 20.0F, f.SizeInPoints)
@@ -262,11 +261,13 @@ Public Class Windows
         Return 1
     End Function
 
-    ''' <summary>SW_HIDE (0) hides; the other commands show, SW_SHOWNA (8) and SW_SHOWNOACTIVATE (4) without activating. Returns whether it was visible.</summary>
+    ''' <summary>SW_HIDE (0) hides; the other commands show, SW_SHOWNA (8) and SW_SHOWNOACTIVATE (4) leaving the active form active. Returns whether it was visible.</summary>
     Public Shared Function ShowWindow(ByVal hWnd As IntPtr, ByVal nCmdShow As Integer) As Long
-        If Control.FromHandle(hWnd) Is Nothing Then Return 0
-        Dim was As Boolean = CBool(XplatUI("IsVisible", hWnd))
-        XplatUI("SetVisible", hWnd, nCmdShow <> 0, nCmdShow <> 8 AndAlso nCmdShow <> 4)
+        Dim c As Control = Control.FromHandle(hWnd), active As Form = Form.ActiveForm
+        If c Is Nothing Then Return 0
+        Dim was As Boolean = c.Visible
+        c.Visible = nCmdShow <> 0
+        If (nCmdShow = 8 OrElse nCmdShow = 4) AndAlso active IsNot Nothing AndAlso active IsNot c Then active.Activate()
         Return If(was, 1, 0)
     End Function
 
@@ -428,10 +429,12 @@ Public Class Windows
 
 #Region "shell32, hhctrl.ocx"
 
-    ''' <summary>The folder dialog; the item ID list it returns is the chosen path, in memory the caller frees with CoTaskMemFree.</summary>
+    ''' <summary>The folder dialog; the item ID list it returns is the chosen path (empty: no file-system folder), in memory the caller frees with CoTaskMemFree.</summary>
     Public Shared Function SHBrowseForFolder(ByVal lpbi As IntPtr) As IntPtr
         Using d As New FolderBrowserDialog
             d.Description = Marshal.PtrToStringAnsi(Marshal.ReadIntPtr(lpbi, 24))
+            d.RootFolder = CType(Marshal.ReadInt32(lpbi, 8), Environment.SpecialFolder) 'pidlRoot as the code gives it: a CSIDL
+            d.ShowNewFolderButton = (Marshal.ReadInt32(lpbi, 32) And &H240) = &H40 'BIF_NEWDIALOGSTYLE without BIF_NONEWFOLDERBUTTON
             If d.ShowDialog(Control.FromHandle(Marshal.ReadIntPtr(lpbi))) <> DialogResult.OK Then Return IntPtr.Zero
             Dim name() As Byte = Enc.GetBytes(IO.Path.GetFileName(d.SelectedPath) & vbNullChar)
             If Marshal.ReadIntPtr(lpbi, 16) <> IntPtr.Zero Then Marshal.Copy(name, 0, Marshal.ReadIntPtr(lpbi, 16), Math.Min(name.Length, 260))
@@ -440,6 +443,7 @@ Public Class Windows
     End Function
 
     Public Shared Function SHGetPathFromIDList(ByVal pidl As IntPtr, ByVal pszPath As IntPtr) As Long
+        If Marshal.PtrToStringAnsi(pidl) = "" Then Return 0
         Dim path() As Byte = Enc.GetBytes(Marshal.PtrToStringAnsi(pidl) & vbNullChar)
         Marshal.Copy(path, 0, pszPath, Math.Min(path.Length, 260))
         Return 1
