@@ -89,7 +89,7 @@ Public Class Windows
                 Dim t() As Byte = AnsiText(box, (Marshal.ReadInt32(wParam, 4) And 1) = 1)
                 n = Math.Min(t.Length, Marshal.ReadInt32(wParam))
                 Marshal.Copy(t, 0, lParam, n)
-                Marshal.WriteByte(lParam, n, 0)
+                If n < Marshal.ReadInt32(wParam) Then Marshal.WriteByte(lParam, n, 0) 'no byte past the cb-byte buffer
                 Return New IntPtr(n)
             Case 1119 'EM_GETTEXTLENGTHEX
                 ' The control's text is Unicode: asked in a code page other than CP_ACP without
