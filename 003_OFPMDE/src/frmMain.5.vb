@@ -336,10 +336,12 @@ Partial Public Class frmMain
             gbCloseFileOnStartup = False
         Else
             System.Windows.Forms.Application.DoEvents()
-            ' If no document exists at giCurDoc, the focus calls fail and loading just ends. Show again
-            ' makes visible a document that was shown before the frame (Mono keeps it hidden).
+            ' If no document exists at giCurDoc, the focus calls fail and loading just ends. Show and
+            ' BringToFront make a document shown before the frame visible and laid out below the tabs
+            ' (Mono keeps it hidden and behind them).
             Try
                 Docs(giCurDoc).Show()
+                Docs(giCurDoc).BringToFront()
                 Docs(giCurDoc).Focus()
                 Docs(giCurDoc).RTB.Focus()
             Catch exc As System.Exception
