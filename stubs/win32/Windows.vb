@@ -17,6 +17,7 @@ Public Class Windows
 
     Private Shared Objects As New Dictionary(Of Integer, Object)
     Private Shared LastHandle As Integer
+    Private Shared StockFont As Integer
     Private Shared Locked As Control
     Private Shared HelpWindows As New List(Of Form)
     Private Shared Enc As System.Text.Encoding = System.Text.Encoding.Default
@@ -216,12 +217,13 @@ Public Class Windows
         Return CType(Internal(GetType(Control).Assembly.GetType("System.Windows.Forms.XplatUIX11"), "RootWindow", BindingFlags.GetField), IntPtr)
     End Function
 
-    ''' <summary>A device context over the window's client area (the screen for the desktop window), with the default GUI font selected.</summary>
+    ''' <summary>A device context over the window's client area (the screen for the desktop window), with the stock GUI font selected.</summary>
     Public Shared Function GetDC(ByVal hWnd As IntPtr) As Long
         Dim dc As New DC
         dc.Window = Control.FromHandle(New IntPtr(I32(hWnd)))
         dc.G = If(dc.Window Is Nothing, Graphics.FromHwnd(IntPtr.Zero), dc.Window.CreateGraphics())
-        dc.Font = AddObject(SystemFonts.DefaultFont)
+        If StockFont = 0 Then StockFont = AddObject(SystemFonts.DefaultFont)
+        dc.Font = StockFont
         Return AddObject(dc)
     End Function
 
@@ -322,7 +324,7 @@ Public Class Windows
     End Function
 
     Public Shared Function DeleteObject(ByVal hObject As Integer) As Long
-        Return If(Objects.Remove(hObject), 1, 0)
+        Return If(hObject = StockFont OrElse Objects.Remove(hObject), 1, 0)
     End Function
 
     Public Shared Function SetBkMode(ByVal hdc As Integer, ByVal mode As Integer) As Long
