@@ -14,10 +14,17 @@
 
 typedef intptr_t P; /* a pointer, or a value that some Declare gives as IntPtr */
 
+/* Mono's own (not in its installed headers): the thread came here from managed code through a
+   P/Invoke, so it must be switched back before it runs the runtime and managed code again. */
+void *mono_threads_enter_gc_unsafe_region(void **stackdata);
+void mono_threads_exit_gc_unsafe_region(void *cookie, void **stackdata);
+
 static P call(MonoMethod **method, const char *name, void **args)
 {
     static MonoImage *image;
     MonoObject *exc = NULL, *ret;
+    void *stackdata, *cookie = mono_threads_enter_gc_unsafe_region(&stackdata);
+    P result = 0;
     if (!image) {
         Dl_info info;
         char path[4096];
@@ -34,11 +41,12 @@ static P call(MonoMethod **method, const char *name, void **args)
         mono_method_desc_free(d);
     }
     ret = mono_runtime_invoke(*method, NULL, args, &exc);
-    if (exc) {
+    if (exc)
         mono_print_unhandled_exception(exc);
-        return 0;
-    }
-    return ret ? *(P *)mono_object_unbox(ret) : 0;
+    else if (ret)
+        result = *(P *)mono_object_unbox(ret);
+    mono_threads_exit_gc_unsafe_region(cookie, &stackdata);
+    return result;
 }
 
 #define FORWARD(name, ...) { static MonoMethod *m; void *a[] = { 0, __VA_ARGS__ }; return call(&m, #name, a + 1); }
