@@ -86,11 +86,11 @@ Public Class Windows
                 If b < 0 OrElse b > box.TextLength Then b = box.TextLength
                 box.Select(Math.Min(a, b), Math.Abs(b - a))
                 Return New IntPtr(b)
-            Case 1118 'EM_GETTEXTEX: CR LF with GT_USECRLF, into the cb bytes of the buffer (the callers size it to the text)
+            Case 1118 'EM_GETTEXTEX: at most cb bytes, CR LF with GT_USECRLF
                 Dim t() As Byte = AnsiText(box, (Marshal.ReadInt32(wParam, 4) And 1) = 1)
                 n = Math.Min(t.Length, Marshal.ReadInt32(wParam))
                 Marshal.Copy(t, 0, lParam, n)
-                If n < Marshal.ReadInt32(wParam) Then Marshal.WriteByte(lParam, n, 0)
+                If n < Marshal.ReadInt32(wParam) Then Marshal.WriteByte(lParam, n, 0) 'no byte past the cb-byte buffer
                 Return New IntPtr(n)
             Case 1119 'EM_GETTEXTLENGTHEX
                 ' The control's text is Unicode: asked in a code page other than CP_ACP without
