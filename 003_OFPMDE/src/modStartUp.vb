@@ -32,7 +32,7 @@ Module modStartUp
     Public TEMPLATES_FILE As String = APP_PATH & "Data\templates.ldf"
     Public FILEINFO_FILE As String = APP_PATH & "Data\fileinfo.xml"
     Public COMREF_FILE As String = APP_PATH & "Help\ComRef\Data\comref.xml"
-    Public PBO_MANAGER_EXE As String = APP_PATH & "\" & PBOMNG_EXE
+    Public PBO_MANAGER_EXE As String = Path.Combine(Application.StartupPath, PBOMNG_EXE)
 
     Public MDIFrame As frmMain
     Public Docs() As frmDoc
