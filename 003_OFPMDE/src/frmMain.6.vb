@@ -420,7 +420,7 @@ Partial Public Class frmMain
 			Next 
 			
 			' Check CLIPBOARD paste candidate
-			ido = Clipboard.GetDataObject()
+			ido = If(Clipboard.GetDataObject(), New DataObject)
 			ido.GetDataPresent(DataFormats.FileDrop)
 			
 			' The first two formats match what mnucProjsCopy puts on the clipboard. FileDrop also
