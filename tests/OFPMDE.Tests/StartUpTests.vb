@@ -10,7 +10,7 @@ Imports Xunit
 Public Class StartUpTests
     Private Shared ReadOnly StartUp As Type = GetType(OFPMDE.CUIProperties).Assembly.GetType("OFPMDE.modStartUp")
 
-    Private Shared Function Field(ByVal name As String) As FieldInfo
+    Friend Shared Function Field(ByVal name As String) As FieldInfo
         Return StartUp.GetField(name, BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static)
     End Function
 
