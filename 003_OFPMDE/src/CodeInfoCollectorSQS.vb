@@ -164,6 +164,7 @@ NextChar:
                     'Notify Quote Couple
                     '--------------------------------------------------
                     oLvi = New ListViewItem
+                    oLvi.Tag = iLineNum
                     oLvi.SubItems(0).Text = FormatMsg(GetRsc("ERR_BAD_COUPLE"), Chr(34))
                     m_RTB.AddErrorRange(iLineNum, False)
                     m_ErrorInfoCol.Add(oLvi)

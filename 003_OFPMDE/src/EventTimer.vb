@@ -136,7 +136,7 @@ Friend NotInheritable Class CCodeInfoTimer
 				pCodeInfo = New CodeInfoCollectorSQS(oRTB, m_arrNewListItems)
 			Case SHEditBox.DOC_TYPES.SQF
 				pCodeInfo = New CodeInfoCollectorSQF(oRTB)
-			Case SHEditBox.DOC_TYPES.SQM, SHEditBox.DOC_TYPES.CNF, SHEditBox.DOC_TYPES.CPP
+			Case SHEditBox.DOC_TYPES.EXT, SHEditBox.DOC_TYPES.SQM, SHEditBox.DOC_TYPES.CNF, SHEditBox.DOC_TYPES.CPP, SHEditBox.DOC_TYPES.H
 				pCodeInfo = New CodeInfoCollectorEXT(oRTB, m_arrNewTreeNodes)
 		End Select
 		' From here on errors are ignored, so exitFlag is still set and the Tick loop can end.

@@ -196,7 +196,7 @@ Public Class frmDoc
                     m_StoredLabels = Nothing
                 End If
 
-            Case DOC_TYPES.EXT, DOC_TYPES.H, DOC_TYPES.CPP
+            Case DOC_TYPES.EXT, DOC_TYPES.H, DOC_TYPES.CPP, DOC_TYPES.SQM
 
                 'store class nodes
                 If MDIFrame.tvwStruct.Nodes.Count > 0 Then
@@ -250,7 +250,7 @@ Public Class frmDoc
 
                 End If
 
-            Case DOC_TYPES.EXT, DOC_TYPES.H, DOC_TYPES.CPP
+            Case DOC_TYPES.EXT, DOC_TYPES.H, DOC_TYPES.CPP, DOC_TYPES.SQM
 
                 'restore class nodes
                 If Not m_StoredClasses Is Nothing Then
@@ -750,7 +750,7 @@ Public Class frmDoc
                 End If
                 MDIFrame.lvwLabels.EndUpdate()
 
-            Case DOC_TYPES.EXT, DOC_TYPES.CPP, DOC_TYPES.H
+            Case DOC_TYPES.EXT, DOC_TYPES.CPP, DOC_TYPES.H, DOC_TYPES.SQM
 
                 Dim TVM As New CTreeNodesManager()
                 TVM.ReplaceNodes(MDIFrame.tvwStruct, m_CIT.m_arrNewTreeNodes)
@@ -762,6 +762,8 @@ Public Class frmDoc
         m_CIT.Dispose()
         m_CIT = Nothing
 
+        ' The collectors mark the errors; they are drawn only with "underline incorrect code" on.
+        If Not UI.UnderlineIncorrectCode Then RTB.ClearErrorRanges()
         RTB.Invalidate()
 
     End Sub

@@ -69,6 +69,19 @@ Public Class frmFindReplace
     Private m_ResultState As RESULT_STATES
     Private Enc As Encoding
 
+    Public Sub New()
+        MyBase.New()
+
+        'This call is required by the Windows Form Designer.
+        InitializeComponent()
+
+        ' The editor's bytes (RTB.m_CharBytes) are in the default ANSI code page.
+        Enc = Encoding.Default
+        ' Expanded shows the result list below the panels; collapsed ends above it.
+        m_FormSizeExpanded = Size
+        m_FormSizeCollapsed = SizeFromClientSize(New Size(ClientSize.Width, lvwResults.Top))
+    End Sub
+
     ''' <summary>
     ''' With no document open, the dialog disposes itself and leaves m_Doc and m_RTB unchanged.
     ''' </summary>

@@ -386,9 +386,9 @@ Partial Public Class frmMain
 		
 		' Type of document
 		Select Case Docs(giCurDoc).RTB.m_DocType
-			Case SHEditBox.DOC_TYPES.SQF  ' For SQF select line
+			Case SHEditBox.DOC_TYPES.SQF, SHEditBox.DOC_TYPES.SQS  ' For SQF and SQS select line
 				Docs(giCurDoc).RTB.GetFirstCharIndexOfLine(lvwErrors.SelectedItems.Item(0).Tag, True)
-			Case SHEditBox.DOC_TYPES.SQS, SHEditBox.DOC_TYPES.CPP, SHEditBox.DOC_TYPES.HPP  ' select line at a specific position
+			Case SHEditBox.DOC_TYPES.EXT, SHEditBox.DOC_TYPES.SQM, SHEditBox.DOC_TYPES.CPP, SHEditBox.DOC_TYPES.HPP  ' select line at a specific position
 				Docs(giCurDoc).RTB.SelectionStart = lvwErrors.SelectedItems.Item(0).Tag
 		End Select
 		Docs(giCurDoc).RTB.Focus()
