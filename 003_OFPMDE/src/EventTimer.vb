@@ -129,6 +129,13 @@ Friend NotInheritable Class CCodeInfoTimer
 	Private Sub GetCodeInfoCallback(ByVal oRTB As Object) ' prototype as System.Threading.TimerCallback
 		Dim pCodeInfo As CodeInfoCollector
 
+		' The collectors fill the main frame's lists and ask the editor for lines. Windows runs such
+		' window messages on the window's own thread; Mono's controls need Invoke for that.
+		If MDIFrame.InvokeRequired Then
+			MDIFrame.Invoke(timerDelegate, New Object() {oRTB})
+			Exit Sub
+		End If
+
 		' Late-bound under Option Strict Off; other document types create no collector but still
 		' end the wait.
 		Select Case oRTB.m_DocType

@@ -77,8 +77,15 @@ Public Class frmFindReplace
 
         ' The editor's bytes (RTB.m_CharBytes) are in the default ANSI code page.
         Enc = Encoding.Default
-        ' Expanded shows the result list below the panels; collapsed ends above it.
-        m_FormSizeExpanded = Size
+        GetFormSizes()
+    End Sub
+
+    ''' <summary>
+    ''' Expanded shows the result list below the panels; collapsed ends above it. Taken again on
+    ''' Load, which scales the layout to the font (AutoScaleBaseSize).
+    ''' </summary>
+    Private Sub GetFormSizes() Handles MyBase.Load
+        m_FormSizeExpanded = SizeFromClientSize(New Size(ClientSize.Width, lvwResults.Bottom + 2))
         m_FormSizeCollapsed = SizeFromClientSize(New Size(ClientSize.Width, lvwResults.Top))
     End Sub
 
