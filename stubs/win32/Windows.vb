@@ -17,6 +17,7 @@ Public Class Windows
 
     Private Shared Objects As New Dictionary(Of Integer, Object)
     Private Shared LastHandle As Integer
+    Private Shared StockFont As Integer
     Private Shared Locked As Control
     Private Shared HelpWindows As New List(Of Form)
     Private Shared Enc As System.Text.Encoding = System.Text.Encoding.Default
@@ -85,11 +86,11 @@ Public Class Windows
                 If b < 0 OrElse b > box.TextLength Then b = box.TextLength
                 box.Select(Math.Min(a, b), Math.Abs(b - a))
                 Return New IntPtr(b)
-            Case 1118 'EM_GETTEXTEX: at most cb bytes, CR LF with GT_USECRLF
+            Case 1118 'EM_GETTEXTEX: CR LF with GT_USECRLF, into the cb bytes of the buffer (the callers size it to the text)
                 Dim t() As Byte = AnsiText(box, (Marshal.ReadInt32(wParam, 4) And 1) = 1)
                 n = Math.Min(t.Length, Marshal.ReadInt32(wParam))
                 Marshal.Copy(t, 0, lParam, n)
-                Marshal.WriteByte(lParam, n, 0)
+                If n < Marshal.ReadInt32(wParam) Then Marshal.WriteByte(lParam, n, 0)
                 Return New IntPtr(n)
             Case 1119 'EM_GETTEXTLENGTHEX
                 ' The control's text is Unicode: asked in a code page other than CP_ACP without
@@ -100,16 +101,16 @@ Public Class Windows
                 Return New IntPtr(n)
             Case 1121 'EM_SETTEXTEX: ST_SELECTION replaces the selection, else the whole text
                 Dim flags As Integer = Marshal.ReadInt32(wParam)
-                If (flags And 2) = 2 Then box.SelectedText = FromAnsi(lParam) Else box.Text = FromAnsi(lParam)
+                If (flags And 2) = 2 Then ReplaceSel(box, FromAnsi(lParam)) Else box.Text = FromAnsi(lParam)
                 If (flags And 1) = 0 Then box.ClearUndo()
                 Return New IntPtr(1)
-            Case 194 'EM_REPLACESEL
-                box.SelectedText = FromAnsi(lParam)
+            Case 194 'EM_REPLACESEL: wParam 0 cannot be undone
+                ReplaceSel(box, FromAnsi(lParam))
                 If w = 0 Then box.ClearUndo()
             Case 1087 'EM_HIDESELECTION
                 Internal(box, "ShowSelection", BindingFlags.SetProperty, w = 0)
             Case 1112 'EM_STOPGROUPTYPING: typing after this is a new undo step
-                Dim undo As Object = Internal(Internal(box, "Document", BindingFlags.GetProperty), "undo", BindingFlags.GetField)
+                Dim undo As Object = UndoOf(box)
                 If Internal(undo, "UndoActionName", BindingFlags.GetProperty) = "Typing" Then
                     Internal(undo, "BeginUserAction", BindingFlags.InvokeMethod, "Unknown")
                     Internal(undo, "EndUserAction", BindingFlags.InvokeMethod)
@@ -146,6 +147,17 @@ Public Class Windows
         Return IntPtr.Zero
     End Function
 
+    Private Shared Function UndoOf(ByVal box As TextBoxBase) As Object
+        Return Internal(Internal(box, "Document", BindingFlags.GetProperty), "undo", BindingFlags.GetField)
+    End Function
+
+    ''' <summary>Replaces the selection as one undo step, which a rich edit control names Unknown.</summary>
+    Private Shared Sub ReplaceSel(ByVal box As TextBoxBase, ByVal text As String)
+        Internal(UndoOf(box), "BeginUserAction", BindingFlags.InvokeMethod, "Unknown")
+        box.SelectedText = text
+        Internal(UndoOf(box), "EndUserAction", BindingFlags.InvokeMethod)
+    End Sub
+
     Private Shared Function FindNode(ByVal nodes As TreeNodeCollection, ByVal handle As IntPtr) As TreeNode
         For Each node As TreeNode In nodes
             If node.Handle = handle Then Return node
@@ -157,12 +169,12 @@ Public Class Windows
 
     ''' <summary>CFM_ masks and CFE_ effects: bold 1, italic 2, underline 4, strikeout 8, colour (CFE_AUTOCOLOR), face, size in twips.</summary>
     Private Shared Function CharFormat(ByVal box As RichTextBox, ByVal bSet As Boolean, ByVal bSelection As Boolean, ByVal cf As IntPtr) As Integer
-        Const CFM_COLOR As Integer = &H40000000, CFM_FACE As Integer = &H20000000, CFM_SIZE As Integer = &H80000000, CFM_WEIGHT As Integer = &H400000
+        Const CFM_COLOR As Integer = &H40000000, CFM_FACE As Integer = &H20000000, CFM_SIZE As Integer = &H80000000
         Dim f As Font = If(bSelection AndAlso box.SelectionFont IsNot Nothing, box.SelectionFont, box.Font)
         Dim col As Color = If(bSelection, box.SelectionColor, box.ForeColor)
         Dim effects As Integer = f.Style And 15
         If Not bSet Then
-            Marshal.WriteInt32(cf, 4, 15 Or CFM_COLOR Or CFM_FACE Or CFM_SIZE Or CFM_WEIGHT)
+            Marshal.WriteInt32(cf, 4, 15 Or CFM_COLOR Or CFM_FACE Or CFM_SIZE)
             Marshal.WriteInt32(cf, 8, effects Or If(col = SystemColors.WindowText, CFM_COLOR, 0))
             Marshal.WriteInt32(cf, 12, CInt(f.SizeInPoints * 20))
             Marshal.WriteInt32(cf, 20, ColorTranslator.ToWin32(col))
@@ -170,10 +182,9 @@ Public Class Windows
             Dim face() As Byte = Enc.GetBytes(f.Name & vbNullChar)
             Marshal.Copy(face, 0, cf + 26, Math.Min(face.Length, 32))
             Marshal.WriteInt16(cf, 58, CShort(If(f.Bold, 700, 400)))
-            Return 15 Or CFM_COLOR Or CFM_FACE Or CFM_SIZE Or CFM_WEIGHT
+            Return 15 Or CFM_COLOR Or CFM_FACE Or CFM_SIZE
         End If
         Dim mask As Integer = Marshal.ReadInt32(cf, 4), bits As Integer = Marshal.ReadInt32(cf, 8)
-        If (mask And CFM_WEIGHT) <> 0 Then mask = mask Or 1 : bits = (bits And Not 1) Or If(Marshal.ReadInt16(cf, 58) >= 600, 1, 0)
         effects = (effects And Not (mask And 15)) Or (bits And mask And 15)
         Dim face2 As String = If((mask And CFM_FACE) <> 0, Marshal.PtrToStringAnsi(cf + 26), f.Name)
         Dim size As Single = If((mask And CFM_SIZE) <> 0, Marshal.ReadInt32(cf, 12) / 20.0F, f.SizeInPoints)
@@ -206,12 +217,13 @@ Public Class Windows
         Return CType(Internal(GetType(Control).Assembly.GetType("System.Windows.Forms.XplatUIX11"), "RootWindow", BindingFlags.GetField), IntPtr)
     End Function
 
-    ''' <summary>A device context over the window's client area (the screen for the desktop window), with the default GUI font selected.</summary>
+    ''' <summary>A device context over the window's client area (the screen for the desktop window), with the stock GUI font selected.</summary>
     Public Shared Function GetDC(ByVal hWnd As IntPtr) As Long
         Dim dc As New DC
         dc.Window = Control.FromHandle(New IntPtr(I32(hWnd)))
         dc.G = If(dc.Window Is Nothing, Graphics.FromHwnd(IntPtr.Zero), dc.Window.CreateGraphics())
-        dc.Font = AddObject(SystemFonts.DefaultFont)
+        If StockFont = 0 Then StockFont = AddObject(SystemFonts.DefaultFont)
+        dc.Font = StockFont
         Return AddObject(dc)
     End Function
 
@@ -251,11 +263,13 @@ Public Class Windows
         Return 1
     End Function
 
-    ''' <summary>SW_HIDE (0) hides; the other commands show, SW_SHOWNA (8) and SW_SHOWNOACTIVATE (4) without activating. Returns whether it was visible.</summary>
+    ''' <summary>SW_HIDE (0) hides; the other commands show, SW_SHOWNA (8) and SW_SHOWNOACTIVATE (4) leaving the active form active. Returns whether it was visible.</summary>
     Public Shared Function ShowWindow(ByVal hWnd As IntPtr, ByVal nCmdShow As Integer) As Long
-        If Control.FromHandle(hWnd) Is Nothing Then Return 0
-        Dim was As Boolean = CBool(XplatUI("IsVisible", hWnd))
-        XplatUI("SetVisible", hWnd, nCmdShow <> 0, nCmdShow <> 8 AndAlso nCmdShow <> 4)
+        Dim c As Control = Control.FromHandle(hWnd), active As Form = Form.ActiveForm
+        If c Is Nothing Then Return 0
+        Dim was As Boolean = c.Visible
+        c.Visible = nCmdShow <> 0
+        If (nCmdShow = 8 OrElse nCmdShow = 4) AndAlso active IsNot Nothing AndAlso active IsNot c Then active.Activate()
         Return If(was, 1, 0)
     End Function
 
@@ -310,7 +324,7 @@ Public Class Windows
     End Function
 
     Public Shared Function DeleteObject(ByVal hObject As Integer) As Long
-        Return If(Objects.Remove(hObject), 1, 0)
+        Return If(hObject = StockFont OrElse Objects.Remove(hObject), 1, 0)
     End Function
 
     Public Shared Function SetBkMode(ByVal hdc As Integer, ByVal mode As Integer) As Long
@@ -417,10 +431,12 @@ Public Class Windows
 
 #Region "shell32, hhctrl.ocx"
 
-    ''' <summary>The folder dialog; the item ID list it returns is the chosen path, in memory the caller frees with CoTaskMemFree.</summary>
+    ''' <summary>The folder dialog; the item ID list it returns is the chosen path (empty: no file-system folder), in memory the caller frees with CoTaskMemFree.</summary>
     Public Shared Function SHBrowseForFolder(ByVal lpbi As IntPtr) As IntPtr
         Using d As New FolderBrowserDialog
             d.Description = Marshal.PtrToStringAnsi(Marshal.ReadIntPtr(lpbi, 24))
+            d.RootFolder = CType(Marshal.ReadInt32(lpbi, 8), Environment.SpecialFolder) 'pidlRoot as the code gives it: a CSIDL
+            d.ShowNewFolderButton = (Marshal.ReadInt32(lpbi, 32) And &H240) = &H40 'BIF_NEWDIALOGSTYLE without BIF_NONEWFOLDERBUTTON
             If d.ShowDialog(Control.FromHandle(Marshal.ReadIntPtr(lpbi))) <> DialogResult.OK Then Return IntPtr.Zero
             Dim name() As Byte = Enc.GetBytes(IO.Path.GetFileName(d.SelectedPath) & vbNullChar)
             If Marshal.ReadIntPtr(lpbi, 16) <> IntPtr.Zero Then Marshal.Copy(name, 0, Marshal.ReadIntPtr(lpbi, 16), Math.Min(name.Length, 260))
@@ -429,6 +445,7 @@ Public Class Windows
     End Function
 
     Public Shared Function SHGetPathFromIDList(ByVal pidl As IntPtr, ByVal pszPath As IntPtr) As Long
+        If Marshal.PtrToStringAnsi(pidl) = "" Then Return 0
         Dim path() As Byte = Enc.GetBytes(Marshal.PtrToStringAnsi(pidl) & vbNullChar)
         Marshal.Copy(path, 0, pszPath, Math.Min(path.Length, 260))
         Return 1
