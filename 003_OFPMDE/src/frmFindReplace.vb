@@ -1317,9 +1317,9 @@ Public Class frmFindReplace
                 End If
 
                 If m_FRI.WholeWord Then
-                    ' bPrevFound marks that the byte before the candidate is a separator; it is
-                    ' reset after every candidate.
-                    If (nCurrentPosition > 0) AndAlso (IsWordSeparator(sFileCharDataList(nCurrentPosition - 1))) Then bPrevFound = True
+                    ' bPrevFound marks that the candidate starts the text or the byte before it
+                    ' is a separator; it is reset after every candidate.
+                    If (nCurrentPosition = 0) OrElse (IsWordSeparator(sFileCharDataList(nCurrentPosition - 1))) Then bPrevFound = True
                     If bPrevFound AndAlso (nCurrentPosition < nFileCharDataListLastUboundWithoutOrig) AndAlso (IsWordSeparator(sFileCharDataList(nCurrentPosition + nFindStringLen))) Then
                         Enc.GetChars(sFileCharDataList, nCurrentPosition, nFindStringLen, sCharString, 0)
                         If StrComp(New String(sCharString), m_FRI.FindWhat, StringComparision) = 0 Then
