@@ -202,7 +202,8 @@ Module modStartUp
     End Function
     Private Sub SetToolTips()
         TTT = New ToolTip
-        TTT.AutoPopDelay = 0
+        ' The longest time Windows keeps a tip up; Mono's ToolTip takes no 0 (it is its timer's interval).
+        TTT.AutoPopDelay = Short.MaxValue
         TTT.InitialDelay = 500
         TTT.ReshowDelay = 0
         TTT.ShowAlways = True
