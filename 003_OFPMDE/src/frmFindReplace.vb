@@ -1419,10 +1419,15 @@ Public Class frmFindReplace
     ''' files without an extension, because Strings.Right then throws.
     ''' </summary>
     Private Function FindInFile(ByVal f As FileInfo) As Boolean
+        Dim nDoc As Int32
+
         GetFRInfo()
 
-        If IsFileOpened(CType(f, FileSystemInfo).FullName) Then
+        If IsFileOpened(CType(f, FileSystemInfo).FullName, nDoc) Then
             m_FRI.State = FR_STATE.FIND
+            ' An open file is searched in its own editor, as ReplaceInFile replaces there.
+            m_Doc = Docs(nDoc)
+            m_RTB = m_Doc.RTB
         Else
             m_FRI.State = FR_STATE.FIND_IN
             m_FRI.File = CType(f, FileSystemInfo).FullName

@@ -22,6 +22,7 @@ Public Class EditorToolsTests
         StartUp.GetField("LDF_FILE").SetValue(Nothing, Path.Combine(bin, "Data", "kwddef.ldf"))
         StartUp.GetField("COMREF_FILE").SetValue(Nothing, Path.Combine(bin, "Help", "ComRef", "Data", "comref.xml"))
         StartUp.GetField("Docs").SetValue(Nothing, Nothing)
+        StartUp.GetField("giCurDoc").SetValue(Nothing, 0)
         For Each s As String In {"LoadDictionaries", "SetToolTips", "LoadMainFrame"}
             StartUp.GetMethod(s, All).Invoke(Nothing, Nothing)
         Next
@@ -120,6 +121,7 @@ Public Class EditorToolsTests
     <Fact>
     Public Sub FindAndReplaceInFiles_AcrossTheProjectFolder()
         Open("a.sqs", "hint 1" & vbCrLf)
+        Open("c.sqs", "x" & vbCrLf)
         Dim b As String = Path.Combine(Dir, "sub", "b.sqf")
         File.WriteAllText(b, "hint 2; hintC 3")
         G("ProjectHandler").CreateProject(Dir)
