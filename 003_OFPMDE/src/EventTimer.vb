@@ -129,6 +129,13 @@ Friend NotInheritable Class CCodeInfoTimer
 	Private Sub GetCodeInfoCallback(ByVal oRTB As Object) ' prototype as System.Threading.TimerCallback
 		Dim pCodeInfo As CodeInfoCollector
 
+		' The collectors fill the main frame's lists and ask the editor for lines. Windows runs such
+		' window messages on the window's own thread; Mono's controls need Invoke for that.
+		If MDIFrame.InvokeRequired Then
+			MDIFrame.Invoke(timerDelegate, New Object() {oRTB})
+			Exit Sub
+		End If
+
 		' Late-bound under Option Strict Off; other document types create no collector but still
 		' end the wait.
 		Select Case oRTB.m_DocType
@@ -136,7 +143,7 @@ Friend NotInheritable Class CCodeInfoTimer
 				pCodeInfo = New CodeInfoCollectorSQS(oRTB, m_arrNewListItems)
 			Case SHEditBox.DOC_TYPES.SQF
 				pCodeInfo = New CodeInfoCollectorSQF(oRTB)
-			Case SHEditBox.DOC_TYPES.SQM, SHEditBox.DOC_TYPES.CNF, SHEditBox.DOC_TYPES.CPP
+			Case SHEditBox.DOC_TYPES.EXT, SHEditBox.DOC_TYPES.SQM, SHEditBox.DOC_TYPES.CNF, SHEditBox.DOC_TYPES.CPP, SHEditBox.DOC_TYPES.H
 				pCodeInfo = New CodeInfoCollectorEXT(oRTB, m_arrNewTreeNodes)
 		End Select
 		' From here on errors are ignored, so exitFlag is still set and the Tick loop can end.

@@ -69,6 +69,26 @@ Public Class frmFindReplace
     Private m_ResultState As RESULT_STATES
     Private Enc As Encoding
 
+    Public Sub New()
+        MyBase.New()
+
+        'This call is required by the Windows Form Designer.
+        InitializeComponent()
+
+        ' The editor's bytes (RTB.m_CharBytes) are in the default ANSI code page.
+        Enc = Encoding.Default
+        GetFormSizes()
+    End Sub
+
+    ''' <summary>
+    ''' Expanded shows the result list below the panels; collapsed ends above it. Taken again on
+    ''' Load, which scales the layout to the font (AutoScaleBaseSize).
+    ''' </summary>
+    Private Sub GetFormSizes() Handles MyBase.Load
+        m_FormSizeExpanded = SizeFromClientSize(New Size(ClientSize.Width, lvwResults.Bottom + 2))
+        m_FormSizeCollapsed = SizeFromClientSize(New Size(ClientSize.Width, lvwResults.Top))
+    End Sub
+
     ''' <summary>
     ''' With no document open, the dialog disposes itself and leaves m_Doc and m_RTB unchanged.
     ''' </summary>
@@ -1297,9 +1317,9 @@ Public Class frmFindReplace
                 End If
 
                 If m_FRI.WholeWord Then
-                    ' bPrevFound marks that the byte before the candidate is a separator; it is
-                    ' reset after every candidate.
-                    If (nCurrentPosition > 0) AndAlso (IsWordSeparator(sFileCharDataList(nCurrentPosition - 1))) Then bPrevFound = True
+                    ' bPrevFound marks that the candidate starts the text or the byte before it
+                    ' is a separator; it is reset after every candidate.
+                    If (nCurrentPosition = 0) OrElse (IsWordSeparator(sFileCharDataList(nCurrentPosition - 1))) Then bPrevFound = True
                     If bPrevFound AndAlso (nCurrentPosition < nFileCharDataListLastUboundWithoutOrig) AndAlso (IsWordSeparator(sFileCharDataList(nCurrentPosition + nFindStringLen))) Then
                         Enc.GetChars(sFileCharDataList, nCurrentPosition, nFindStringLen, sCharString, 0)
                         If StrComp(New String(sCharString), m_FRI.FindWhat, StringComparision) = 0 Then
@@ -1399,10 +1419,15 @@ Public Class frmFindReplace
     ''' files without an extension, because Strings.Right then throws.
     ''' </summary>
     Private Function FindInFile(ByVal f As FileInfo) As Boolean
+        Dim nDoc As Int32
+
         GetFRInfo()
 
-        If IsFileOpened(CType(f, FileSystemInfo).FullName) Then
+        If IsFileOpened(CType(f, FileSystemInfo).FullName, nDoc) Then
             m_FRI.State = FR_STATE.FIND
+            ' An open file is searched in its own editor, as ReplaceInFile replaces there.
+            m_Doc = Docs(nDoc)
+            m_RTB = m_Doc.RTB
         Else
             m_FRI.State = FR_STATE.FIND_IN
             m_FRI.File = CType(f, FileSystemInfo).FullName
