@@ -44,7 +44,8 @@ Public Class RTBTests
     ''' <summary>The colours drawn over the characters iStart to iEnd - 1 of a line and just below, read back from the screen.</summary>
     Private Function Drawn(ByVal iStart As Integer, ByVal iEnd As Integer) As List(Of Color)
         m_Rtb.Invalidate()
-        For i As Integer = 1 To 5
+        m_Rtb.Update()
+        For i As Integer = 1 To 10
             Application.DoEvents()
             Threading.Thread.Sleep(50)
         Next
