@@ -1020,11 +1020,11 @@ Public Class CProjectHandler
         End Try
 
         ' The open document is updated only after the move succeeded. FilePath keeps a trailing
-        ' backslash because callers join FilePath + FileName. The tab keeps its " * " marker while
+        ' separator because callers join FilePath + FileName. The tab keeps its " * " marker while
         ' the document is modified.
         If IsFileOpened(sourceFile, lid) Then
             Dim fi As New FileInfo(destFile)
-            Docs(lid).FilePath = fi.DirectoryName & "\"
+            Docs(lid).FilePath = fi.DirectoryName & Path.DirectorySeparatorChar
             Docs(lid).FileName = fi.Name
             If Docs(lid).RTB.Modified Then
                 TopFrame.GetTab(lid).Text = fi.Name & " * "

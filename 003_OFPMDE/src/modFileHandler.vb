@@ -128,7 +128,7 @@ Module modFileHandler
         With Docx
             .Loading = True
             .FileName = fInfo.Name
-            .FilePath = CStr(fInfo.DirectoryName) & "\"
+            .FilePath = CStr(fInfo.DirectoryName) & IO.Path.DirectorySeparatorChar
             .DocType = enmDocType
 
             Select Case enmDocType
@@ -225,9 +225,9 @@ Module modFileHandler
 
         'Save the file to location
         Docx.RTB.SaveFile(fInfo.FullName)
-        ' The trailing backslash is kept so that FilePath & FileName gives the full path, as
+        ' The trailing separator is kept so that FilePath & FileName gives the full path, as
         ' FileSave and IsFileOpened expect.
-        Docx.FilePath = fInfo.DirectoryName & "\"
+        Docx.FilePath = fInfo.DirectoryName & IO.Path.DirectorySeparatorChar
         Docx.FileName = fInfo.Name
         TopFrame.GetTab(iDocId).Text = Docx.FileName & " "
         Call MDIFrame.RefreshSB(-1, False)
@@ -347,7 +347,7 @@ Module modFileHandler
 
             For Each frm In Docs
                 If Not frm Is Nothing Then
-                    ' FilePath always ends with a backslash, so the concatenation is the full
+                    ' FilePath always ends with a separator, so the concatenation is the full
                     ' path. The comparison ignores case. Untitled documents have an empty FilePath
                     ' and do not match a real path.
                     If String.Compare(frm.FilePath & frm.FileName, sFilePath, True) = 0 Then
