@@ -114,7 +114,7 @@ Module modFileHandler
 
         If enmDocType = SHEditBox.DOC_TYPES.UNKNOWN Then
             If bShowWarningMsg Then
-                MsgBox(FormatMsg(GetRsc("ERR_FILE_UNSUPPORTED") & "*" & fInfo.Extension.ToUpper()), MsgBoxStyle.Exclamation, GetRsc("APP_TITLE_SHORT"))
+                MsgBox(FormatMsg(GetRsc("ERR_FILE_UNSUPPORTED"), "*" & fInfo.Extension.ToUpper()), MsgBoxStyle.Exclamation, GetRsc("APP_TITLE_SHORT"))
             End If
             fInfo = Nothing
             Return False
