@@ -289,6 +289,7 @@ Public Class frmDoc
         ' Errors from focusing are ignored. The result comes from RTB.Focus alone.
         On Error Resume Next
 
+        Activate()
         MyBase.Focus()
         Return RTB.Focus()
 

@@ -352,6 +352,10 @@ Partial Public Class frmMain
 		Dim response As MsgBoxResult
 		Dim bAnyDocChanged As Boolean
 
+		' Mono raises Closing once more for the Application.Exit below; Windows raises only FormClosing there.
+		Static bExiting As Boolean
+		If bExiting Then Exit Sub
+
 		'check for unsaved docs
 		bAnyDocChanged = IsAnyDocChanged()
 
@@ -382,6 +386,7 @@ Partial Public Class frmMain
 		UI.SaveSettings()
 
 		'exit application
+		bExiting = True
 		System.Windows.Forms.Application.Exit()
 	End Sub
 	
