@@ -58,7 +58,7 @@ Partial Public Class frmMain
 	End Sub
 	
 	Private Sub mnuEdiClearClpbrd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuEdiClearClpbrd.Click
-		System.Windows.Forms.Clipboard.SetDataObject(Nothing)
+		System.Windows.Forms.Clipboard.Clear()
 	End Sub
 	
 	Private Sub mnuEditSelectAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuEditSelectAll.Click
