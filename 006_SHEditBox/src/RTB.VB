@@ -130,6 +130,7 @@ Public NotInheritable Class RTB
     Private m_iEditedLine As Object = -1
     Private m_bDoNotEvents As Boolean
     Private m_bModified As Boolean
+    Private m_bMadeBeforeParent As Boolean
     Private m_InsertTabs As Integer
     Private Enc As System.Text.Encoding = System.Text.Encoding.Default
 
@@ -1422,6 +1423,18 @@ exit_sub:
         End If
 
         MyBase.OnMouseDown(e)
+    End Sub
+
+    Protected Overrides Sub OnHandleCreated(ByVal e As System.EventArgs)
+        MyBase.OnHandleCreated(e)
+        ' The Font setter asks for the window before its parent has one. .NET moves such a window into
+        ' the parent later; Mono leaves it in a hidden foster window, so there it is made again when shown.
+        m_bMadeBeforeParent = Type.GetType("Mono.Runtime") IsNot Nothing AndAlso (Parent Is Nothing OrElse Not Parent.IsHandleCreated)
+    End Sub
+
+    Protected Overrides Sub OnVisibleChanged(ByVal e As System.EventArgs)
+        MyBase.OnVisibleChanged(e)
+        If m_bMadeBeforeParent AndAlso Visible AndAlso Parent.IsHandleCreated Then RecreateHandle()
     End Sub
 
     Protected Overrides Sub OnModifiedChanged(ByVal e As System.EventArgs)
