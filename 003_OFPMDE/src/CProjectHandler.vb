@@ -583,7 +583,7 @@ Public Class CProjectHandler
                         MsgBox(GetRsc("ERR_FILE_CHANGE_EXTENSION_NOT_ALLOWED"), 48, GetRsc("APP_TITLE_SHORT"))
                         e.CancelEdit = True
                     ElseIf RenameFile(e.Node.Tag, e.Node.Parent.Tag & "\" & e.Label) Then
-                        e.Node.Tag = e.Node.Parent.Tag & "\" & e.Label
+                        e.Node.Tag = e.Node.Parent.Tag & Path.DirectorySeparatorChar & e.Label
                         SPNodeText = e.Node.Tag
                     Else
                         MsgBox(GetRsc("ERR_TVW_PROJ_CANT_RENAME_FILE"), 48, "OFPMDE")
@@ -610,9 +610,9 @@ Public Class CProjectHandler
                         MsgBox(GetRsc("ERR_DIR_ALREADY_EXISTS"), 48, GetRsc("APP_TITLE_SHORT"))
                         e.Node.EndEdit(True)
                     Else
-                        If RenameDirectory(e.Node.Tag, e.Node.Parent.Tag & "\" & _
+                        If RenameDirectory(e.Node.Tag, e.Node.Parent.Tag & Path.DirectorySeparatorChar & _
                         e.Label) Then
-                            e.Node.Tag = e.Node.Parent.Tag & "\" & e.Label
+                            e.Node.Tag = e.Node.Parent.Tag & Path.DirectorySeparatorChar & e.Label
                             SPNodeText = e.Node.Tag
                         End If
 
@@ -1134,8 +1134,9 @@ Public Class CProjectHandler
         End If
 
         ' Drag and drop reuses Paste through the clipboard. The user's clipboard content is saved
-        ' first and put back after Paste, so a drop leaves the clipboard as it was.
-        oT = Clipboard.GetDataObject
+        ' first and put back after Paste, so a drop leaves the clipboard as it was. Mono gives Nothing
+        ' for an empty clipboard.
+        oT = If(Clipboard.GetDataObject, New DataObject)
         Clipboard.SetDataObject(IsFolder)
         Paste()
         Clipboard.SetDataObject(oT)

@@ -419,8 +419,8 @@ Partial Public Class frmMain
 				ctrl.Enabled = True
 			Next 
 			
-			' Check CLIPBOARD paste candidate
-			ido = Clipboard.GetDataObject()
+			' Check CLIPBOARD paste candidate (Mono gives Nothing for an empty clipboard)
+			ido = If(Clipboard.GetDataObject(), New DataObject)
 			ido.GetDataPresent(DataFormats.FileDrop)
 			
 			' The first two formats match what mnucProjsCopy puts on the clipboard. FileDrop also
