@@ -289,7 +289,7 @@ Public Class frmDoc
         ' Errors from focusing are ignored. The result comes from RTB.Focus alone.
         On Error Resume Next
 
-        Activate()
+        Activate() ' Mono brings a focused MDI child to the front only when it is activated
         MyBase.Focus()
         Return RTB.Focus()
 
