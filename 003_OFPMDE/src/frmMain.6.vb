@@ -58,7 +58,7 @@ Partial Public Class frmMain
 	End Sub
 	
 	Private Sub mnuEdiClearClpbrd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuEdiClearClpbrd.Click
-		System.Windows.Forms.Clipboard.SetDataObject(Nothing)
+		System.Windows.Forms.Clipboard.Clear()
 	End Sub
 	
 	Private Sub mnuEditSelectAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuEditSelectAll.Click
@@ -419,7 +419,7 @@ Partial Public Class frmMain
 				ctrl.Enabled = True
 			Next 
 			
-			' Check CLIPBOARD paste candidate
+			' Check CLIPBOARD paste candidate (Mono gives Nothing for an empty clipboard)
 			ido = If(Clipboard.GetDataObject(), New DataObject)
 			ido.GetDataPresent(DataFormats.FileDrop)
 			

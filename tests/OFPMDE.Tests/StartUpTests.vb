@@ -14,7 +14,7 @@ Public Class StartUpTests
         Return StartUp.GetField(name, BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static)
     End Function
 
-    Private Shared Function LoadDictionaries(ByVal sLdfFile As String) As Boolean
+    Friend Shared Function LoadDictionaries(ByVal sLdfFile As String) As Boolean
         Field("UI").SetValue(Nothing, New OFPMDE.CUIProperties)
         Field("LDF_FILE").SetValue(Nothing, sLdfFile)
         Return CBool(StartUp.GetMethod("LoadDictionaries", BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, Nothing))
