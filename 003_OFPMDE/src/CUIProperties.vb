@@ -619,7 +619,7 @@ Partial Public Class CUIProperties
         HOFPFileExt.Close() : HOFPFileExt = Nothing
 
         'HKEY_CLASSES_ROOT\Applications\OFPMDE.exe
-        HOFPFileExeList = HKeyRoot.OpenSubKey("Applications", True)
+        HOFPFileExeList = HKeyRoot.CreateSubKey("Applications")
         Try
             ' The Applications entry is also rebuilt from scratch, for the same reason as the
             ' ProgID tree.
@@ -1000,7 +1000,6 @@ Partial Public Class CUIProperties
 
         ' Assigning through the setter gives the clone its own CultureInfo.
         clone.Language = Language
-        clone.Font.Dispose()
         clone.Font = Nothing
         clone.Font = New Font(Font, Font.Style)
     End Sub

@@ -340,7 +340,7 @@ Partial Public Class frmUIOptions
     Private Sub ResetApplication()
 
         Dim bModified As Boolean
-        For Each fd As frmDoc In Docs
+        For Each fd As frmDoc In If(Docs, New frmDoc() {})
             If Not fd Is Nothing Then
                 ' Reloading settings and rechecking the text can set Modified. The flag is
                 ' captured first and restored when it was False, so documents the user never
