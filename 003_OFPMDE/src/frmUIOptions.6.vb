@@ -233,13 +233,13 @@ Partial Public Class frmUIOptions
     Private Sub btnSaveExit_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSaveExit.Click
         Me.SaveUserSettings()
         Me.ResetApplication()
-        Me.m_TmpUI = Nothing
         Me.Close()
+        Me.m_TmpUI = Nothing
     End Sub
     Private Sub btnExit_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnExit.Click
         ' Closes without saving, so every change made in the dialog is discarded.
-        Me.m_TmpUI = Nothing
         Me.Close()
+        Me.m_TmpUI = Nothing
     End Sub
     Private Sub btnDefault_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnDefault.Click
         Me.LoadDefaults()
