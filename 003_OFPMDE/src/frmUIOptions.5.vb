@@ -342,14 +342,13 @@ Partial Public Class frmUIOptions
         Dim bModified As Boolean
         For Each fd As frmDoc In If(Docs, New frmDoc() {})
             If Not fd Is Nothing Then
-                ' Reloading settings and rechecking the text can set Modified. The flag is
-                ' captured first and restored when it was False, so documents the user never
-                ' edited are not reported as unsaved. A document that was already modified
-                ' stays modified.
+                ' Reloading settings and rechecking the text change Modified. The flag is
+                ' captured first and restored, so documents the user never edited are not
+                ' reported as unsaved. A document that was already modified stays modified.
                 bModified = fd.RTB.Modified
                 fd.LoadUISettings()
                 fd.RTB.RecheckWholeDocument()
-                If Not bModified Then fd.RTB.Modified = False
+                fd.RTB.Modified = bModified
                 bModified = False
             End If
         Next

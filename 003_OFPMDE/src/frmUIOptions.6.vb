@@ -237,7 +237,9 @@ Partial Public Class frmUIOptions
         Me.m_TmpUI = Nothing
     End Sub
     Private Sub btnExit_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnExit.Click
-        ' Closes without saving, so every change made in the dialog is discarded.
+        ' Closes without saving, so every change made in the dialog is discarded. The keyword
+        ' dictionaries, which the first-letter boxes change at once, are set back first.
+        Me.m_TmpUI.KwdFirstCharUpper = UI.KwdFirstCharUpper
         Me.Close()
         Me.m_TmpUI = Nothing
     End Sub
