@@ -329,7 +329,7 @@ Partial Public Class CUIProperties
 
         'Save recent files
         RegElem = Nothing
-        RegElem = RegOFPMDE.OpenSubKey("RecentFiles", True)
+        RegOFPMDE.DeleteSubKey("RecentFiles") 'written anew, so no entry past the new count stays
         If RegElem Is Nothing Then RegElem = RegOFPMDE.CreateSubKey("RecentFiles")
         If RecentFilesCount > 0 Then
             ' Entries that are Nothing are skipped and LastIndex only advances on a write.
@@ -348,7 +348,7 @@ Partial Public Class CUIProperties
 
         'Save recent projects
         RegElem = Nothing
-        RegElem = RegOFPMDE.OpenSubKey("RecentProjs", True)
+        RegOFPMDE.DeleteSubKey("RecentProjs") 'written anew, so no entry past the new count stays
         If RegElem Is Nothing Then RegElem = RegOFPMDE.CreateSubKey("RecentProjs")
         If RecentProjectsCount > 0 Then
             For i = 0 To m_RecentProjs.GetUpperBound(0)

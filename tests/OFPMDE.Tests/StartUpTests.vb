@@ -10,11 +10,11 @@ Imports Xunit
 Public Class StartUpTests
     Private Shared ReadOnly StartUp As Type = GetType(OFPMDE.CUIProperties).Assembly.GetType("OFPMDE.modStartUp")
 
-    Private Shared Function Field(ByVal name As String) As FieldInfo
+    Friend Shared Function Field(ByVal name As String) As FieldInfo
         Return StartUp.GetField(name, BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static)
     End Function
 
-    Private Shared Function LoadDictionaries(ByVal sLdfFile As String) As Boolean
+    Friend Shared Function LoadDictionaries(ByVal sLdfFile As String) As Boolean
         Field("UI").SetValue(Nothing, New OFPMDE.CUIProperties)
         Field("LDF_FILE").SetValue(Nothing, sLdfFile)
         Return CBool(StartUp.GetMethod("LoadDictionaries", BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, Nothing))
