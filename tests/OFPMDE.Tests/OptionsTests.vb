@@ -20,17 +20,7 @@ Public Class OptionsTests
     Private ReadOnly HKCR As RegistryKey = Registry.ClassesRoot, HKCU As RegistryKey = Registry.CurrentUser
     Private ReadOnly saved As New List(Of Tuple(Of RegistryKey, String, Dictionary(Of String, Object)))
     Private ReadOnly dir As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
-    Private Shared frame As Form
-    ' The forms live on one thread, as in the program: each test runs its steps there.
-    Private Shared ReadOnly Work As New System.Collections.Concurrent.BlockingCollection(Of Action)
-
-    Shared Sub New()
-        Dim t As New Threading.Thread(Sub()
-                                          For Each a As Action In Work.GetConsumingEnumerable() : a() : Next
-                                      End Sub)
-        t.IsBackground = True
-        t.Start()
-    End Sub
+    Private ReadOnly frame As Form
 
     Public Sub New()
         Directory.CreateDirectory(dir)
@@ -43,14 +33,10 @@ Public Class OptionsTests
         Dim bin As String = AppDomain.CurrentDomain.BaseDirectory
         StartUpTests.Field("COMREF_FILE").SetValue(Nothing, Path.Combine(bin, "Help", "ComRef", "Data", "comref.xml"))
         StartUpTests.Field("FILEINFO_FILE").SetValue(Nothing, Path.Combine(bin, "Data", "fileinfo.xml"))
-        OnUI(Sub()
-            Assert.True(StartUpTests.LoadDictionaries(Path.Combine(bin, "Data", "kwddef.ldf")))
-            If frame Is Nothing Then
-                Run("modStartUp.LoadMainFrame")
-                frame = StartUpTests.Field("MDIFrame").GetValue(Nothing)
-                frame.Show()
-            End If
-        End Sub)
+        Assert.True(StartUpTests.LoadDictionaries(Path.Combine(bin, "Data", "kwddef.ldf")))
+        Run("modStartUp.LoadMainFrame")
+        frame = StartUpTests.Field("MDIFrame").GetValue(Nothing)
+        frame.Show()
     End Sub
 
     ' Remembers the key's tree (path\name -> value), or its outermost missing parent, and removes it.
@@ -75,6 +61,7 @@ Public Class OptionsTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        Run("modStartUp.DestroyGlobals")
         For Each s As Tuple(Of RegistryKey, String, Dictionary(Of String, Object)) In saved
             s.Item1.DeleteSubKeyTree(s.Item2, False)
             For Each v As KeyValuePair(Of String, Object) In If(s.Item3, New Dictionary(Of String, Object))
@@ -85,21 +72,6 @@ Public Class OptionsTests
             Next
         Next
         Directory.Delete(dir, True)
-    End Sub
-
-    Private Shared Sub OnUI(ByVal body As Action)
-        Dim err As Runtime.ExceptionServices.ExceptionDispatchInfo = Nothing
-        Dim done As New Threading.ManualResetEventSlim()
-        Work.Add(Sub()
-            Try
-                body()
-            Catch ex As Exception
-                err = Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(ex)
-            End Try
-            done.Set()
-        End Sub)
-        If Not done.Wait(60000) Then Throw New TimeoutException()
-        If err IsNot Nothing Then err.Throw()
     End Sub
 
     Private Shared Function UI() As OFPMDE.CUIProperties
@@ -146,200 +118,177 @@ Public Class OptionsTests
 
     <Fact>
     Public Sub Languages_MenusShowTheChosenLanguageFallingBackToEnglish()
-        OnUI(Sub()
-            StartUpTests.Field("Docs").SetValue(Nothing, Nothing) 'no document open
-            Dim dlg As OFPMDE.frmUIOptions = Options(0)
-            M(dlg, "rbCZ").Checked = True
-            M(dlg, "rbHelpCZ").Checked = True
-            M(frame, "mnuFile").Text = ""
-            Raise(dlg, "btnSaveExit_Click")
-            Assert.Equal("cs", Value(HKCU, Settings, "Language"))
-            Assert.EndsWith("OFPEditorHelpCZ.chm", UI.ContextHelpFile)
-            Assert.Equal("&File", M(frame, "mnuFile").Text)
-        End Sub)
+        Dim dlg As OFPMDE.frmUIOptions = Options(0)
+        M(dlg, "rbCZ").Checked = True
+        M(dlg, "rbHelpCZ").Checked = True
+        M(frame, "mnuFile").Text = ""
+        Raise(dlg, "btnSaveExit_Click")
+        Assert.Equal("cs", Value(HKCU, Settings, "Language"))
+        Assert.EndsWith("OFPEditorHelpCZ.chm", UI.ContextHelpFile)
+        Assert.Equal("&File", M(frame, "mnuFile").Text)
     End Sub
 
     <Fact>
     Public Sub FontAndDocument_OpenDocumentTakesTheNewFont()
-        OnUI(Sub()
-            Dim doc As OFPMDE.frmDoc = OpenDoc("hint")
-            Dim dlg As OFPMDE.frmUIOptions = Options(1, 0)
-            Dim fonts As ComboBox = M(dlg, "cbFonts")
-            fonts.SelectedIndex = If(fonts.SelectedIndex = 0, 1, 0)
-            M(dlg, "nudFontSize").Value = 14
-            M(dlg, "chkVerifyClosingApp").Checked = False
-            Raise(dlg, "btnSaveExit_Click")
-            Assert.Equal(fonts.SelectedItem, doc.RTB.Font.Name)
-            Assert.Equal(UI.Font, doc.RTB.Font)
-            Assert.Equal("14", Value(HKCU, Settings, "FontSize"))
-            Assert.Equal("False", Value(HKCU, Settings, "VerifyClosingApp"))
-        End Sub)
+        Dim doc As OFPMDE.frmDoc = OpenDoc("hint")
+        Dim dlg As OFPMDE.frmUIOptions = Options(1, 0)
+        Dim fonts As ComboBox = M(dlg, "cbFonts")
+        fonts.SelectedIndex = If(fonts.SelectedIndex = 0, 1, 0)
+        M(dlg, "nudFontSize").Value = 14
+        M(dlg, "chkVerifyClosingApp").Checked = False
+        Raise(dlg, "btnSaveExit_Click")
+        Assert.Equal(fonts.SelectedItem, doc.RTB.Font.Name)
+        Assert.Equal(UI.Font, doc.RTB.Font)
+        Assert.Equal("14", Value(HKCU, Settings, "FontSize"))
+        Assert.Equal("False", Value(HKCU, Settings, "VerifyClosingApp"))
     End Sub
 
     <Fact>
     Public Sub Others_RecentCountsAndStartUpChoicesAreReadByTheNextStart()
-        OnUI(Sub()
-            For Each f As String In New String() {"a", "b", "c", "d"}
-                UI.AddRecentFile(Path.Combine(dir, f))
-            Next
-            Dim dlg As OFPMDE.frmUIOptions = Options(1, 1)
-            M(dlg, "udRecentFiles").Value = 3
-            Raise(dlg, "udRecentFiles_Validating", New System.ComponentModel.CancelEventArgs(), M(dlg, "udRecentFiles"))
-            M(dlg, "chkDLGPaths").Checked = False
-            M(dlg, "rbInfoHeadersCZ").Checked = True
-            M(dlg, "chkSplash").Checked = False
-            M(dlg, "cbStartupFile").SelectedIndex = 1
-            Raise(dlg, "btnSaveExit_Click")
-            UI.AddRecentFile(Path.Combine(dir, "e"))
-            UI.SaveSettings()
+        For Each f As String In New String() {"a", "b", "c", "d"}
+            UI.AddRecentFile(Path.Combine(dir, f))
+        Next
+        Dim dlg As OFPMDE.frmUIOptions = Options(1, 1)
+        M(dlg, "udRecentFiles").Value = 3
+        Raise(dlg, "udRecentFiles_Validating", New System.ComponentModel.CancelEventArgs(), M(dlg, "udRecentFiles"))
+        M(dlg, "chkDLGPaths").Checked = False
+        M(dlg, "rbInfoHeadersCZ").Checked = True
+        M(dlg, "chkSplash").Checked = False
+        M(dlg, "cbStartupFile").SelectedIndex = 1
+        Raise(dlg, "btnSaveExit_Click")
+        UI.AddRecentFile(Path.Combine(dir, "e"))
+        UI.SaveSettings()
 
-            Dim restart As New OFPMDE.CUIProperties
-            restart.LoadSettings()
-            Assert.Equal(OFPMDE.CUIProperties.STARTUP_FILE.SQF, CType(M(restart, "FileOnStartup"), OFPMDE.CUIProperties.STARTUP_FILE))
-            Assert.False(M(restart, "ShowSplash") OrElse M(restart, "SeparatePaths"))
-            Assert.Equal("cs", M(restart, "InsertInfoHeaders").Language)
-            Assert.Equal(3, CInt(restart.RecentFilesCount))
-            Assert.Equal(Path.Combine(dir, "e"), restart.RecentFiles(0).Text)
-        End Sub)
+        Dim restart As New OFPMDE.CUIProperties
+        restart.LoadSettings()
+        Assert.Equal(OFPMDE.CUIProperties.STARTUP_FILE.SQF, CType(M(restart, "FileOnStartup"), OFPMDE.CUIProperties.STARTUP_FILE))
+        Assert.False(M(restart, "ShowSplash") OrElse M(restart, "SeparatePaths"))
+        Assert.Equal("cs", M(restart, "InsertInfoHeaders").Language)
+        Assert.Equal(3, CInt(restart.RecentFilesCount))
+        Assert.Equal(Path.Combine(dir, "e"), restart.RecentFiles(0).Text)
     End Sub
 
     <Fact>
     Public Sub HighlighterAndChecker_OpenDocumentIsRecheckedWithTheNewRules()
-        OnUI(Sub()
-            Dim doc As OFPMDE.frmDoc = OpenDoc("HINT ""x""; PLAYER SETDAMMAGE 1" & vbCr)
-            doc.RTB.Modified = True
-            Dim dlg As OFPMDE.frmUIOptions = Options(2)
-            M(dlg, "chkSHCommentsOnly").Checked = True
-            Raise(dlg, "TreeView1_AfterSelect", New TreeViewEventArgs(M(dlg, "TreeView1").Nodes(3)))
-            M(dlg, "chkUnderlineIncorrect").Checked = False
-            M(dlg, "rbCasingAlways").Checked = True
-            M(dlg, "chkFirstCHar").Checked = False
-            M(dlg, "rbSignfHandlCheck").Checked = True
-            Raise(dlg, "btnSaveExit_Click")
-            Assert.StartsWith("hint ""x""; player setDammage 1", doc.RTB.Text)
-            Assert.True(doc.RTB.Modified AndAlso doc.RTB.m_bSHCommentsOnly)
-            Assert.Equal(SHEditBox.KWD_CASING_TYPES.ALWAYS, doc.RTB.m_bKwdCasing)
-            Assert.Equal(SHEditBox.SIGNIFICANT_KWD_HANDLING.CHECK_LOWER, doc.RTB.m_KwdSignfHandling)
-            Assert.Equal("False", Value(HKCU, Settings, "UnderlineIncorrectCode"))
-        End Sub)
+        Dim doc As OFPMDE.frmDoc = OpenDoc("HINT ""x""; PLAYER SETDAMMAGE 1" & vbCr)
+        doc.RTB.Modified = True
+        Dim dlg As OFPMDE.frmUIOptions = Options(2)
+        M(dlg, "chkSHCommentsOnly").Checked = True
+        Raise(dlg, "TreeView1_AfterSelect", New TreeViewEventArgs(M(dlg, "TreeView1").Nodes(3)))
+        M(dlg, "chkUnderlineIncorrect").Checked = False
+        M(dlg, "rbCasingAlways").Checked = True
+        M(dlg, "chkFirstCHar").Checked = False
+        M(dlg, "rbSignfHandlCheck").Checked = True
+        Raise(dlg, "btnSaveExit_Click")
+        Assert.StartsWith("hint ""x""; player setDammage 1", doc.RTB.Text)
+        Assert.True(doc.RTB.Modified AndAlso doc.RTB.m_bSHCommentsOnly)
+        Assert.Equal(SHEditBox.KWD_CASING_TYPES.ALWAYS, doc.RTB.m_bKwdCasing)
+        Assert.Equal(SHEditBox.SIGNIFICANT_KWD_HANDLING.CHECK_LOWER, doc.RTB.m_KwdSignfHandling)
+        Assert.Equal("False", Value(HKCU, Settings, "UnderlineIncorrectCode"))
     End Sub
 
     <Fact>
     Public Sub QuickKeywordMenu_OpenDocumentTakesTheStyle()
-        OnUI(Sub()
-            Dim doc As OFPMDE.frmDoc = OpenDoc("")
-            Dim dlg As OFPMDE.frmUIOptions = Options(4)
-            M(dlg, "rbQKMThreeChars").Checked = True
-            M(dlg, "chkQKMShowInQuotes").Checked = True
-            Raise(dlg, "btnSaveExit_Click")
-            Assert.Equal(OFPMDE.QKM_STYLES.THREECHARS, doc.QKMStyle)
-            Assert.Equal("True", Value(HKCU, Settings, "QKMShowInQuotes"))
-        End Sub)
+        Dim doc As OFPMDE.frmDoc = OpenDoc("")
+        Dim dlg As OFPMDE.frmUIOptions = Options(4)
+        M(dlg, "rbQKMThreeChars").Checked = True
+        M(dlg, "chkQKMShowInQuotes").Checked = True
+        Raise(dlg, "btnSaveExit_Click")
+        Assert.Equal(OFPMDE.QKM_STYLES.THREECHARS, doc.QKMStyle)
+        Assert.Equal("True", Value(HKCU, Settings, "QKMShowInQuotes"))
     End Sub
 
     <Fact>
     Public Sub Paths_AnOggFromTheProjectTreeOpensInTheChosenProgram()
-        OnUI(Sub()
-            Dim player As String = Path.Combine(dir, "play")
-            File.WriteAllText(player, "#!/bin/sh" & vbLf & "echo ""$1"" > """ & player & ".out""" & vbLf)
-            Process.Start("chmod", "+x " & player).WaitForExit()
-            Dim dlg As OFPMDE.frmUIOptions = Options(6)
-            M(dlg, "tbPathsOGG").Text = player
-            M(dlg, "tbPathsMP3").Text = Path.Combine(dir, "missing")
-            Raise(dlg, "btnSaveExit_Click")
-            Assert.Null(M(UI, "ExternalPrograms").MP3)
-            File.WriteAllText(player & ".ogg", "")
-            Run("modGlb.OpenExternalyHandledFile", New FileInfo(player & ".ogg"))
-            For i As Integer = 1 To 50
-                If File.Exists(player & ".out") Then Exit For
-                Threading.Thread.Sleep(200)
-            Next
-            Assert.Equal(player & ".ogg", File.ReadAllText(player & ".out").Trim())
-        End Sub)
+        Dim player As String = Path.Combine(dir, "play")
+        File.WriteAllText(player, "#!/bin/sh" & vbLf & "echo ""$1"" > """ & player & ".out""" & vbLf)
+        Process.Start("chmod", "+x " & player).WaitForExit()
+        Dim dlg As OFPMDE.frmUIOptions = Options(6)
+        M(dlg, "tbPathsOGG").Text = player
+        M(dlg, "tbPathsMP3").Text = Path.Combine(dir, "missing")
+        Raise(dlg, "btnSaveExit_Click")
+        Assert.Null(M(UI, "ExternalPrograms").MP3)
+        File.WriteAllText(player & ".ogg", "")
+        Run("modGlb.OpenExternalyHandledFile", New FileInfo(player & ".ogg"))
+        For i As Integer = 1 To 50
+            If File.Exists(player & ".out") Then Exit For
+            Threading.Thread.Sleep(200)
+        Next
+        Assert.Equal(player & ".ogg", File.ReadAllText(player & ".out").Trim())
     End Sub
 
     <Fact>
     Public Sub Associations_TickingWritesTheKeys_UntickingRemovesThem()
-        OnUI(Sub()
-            Dim dlg As OFPMDE.frmUIOptions = Options(5)
-            M(dlg, "chkAssocSQM").Checked = True
-            Raise(dlg, "btnSaveExit_Click")
-            Assert.Equal("OfpMde.3.File", Value(HKCR, ".sqm", ""))
-            Assert.NotNull(Value(HKCR, ".sqm\OpenWithList\OFPMDE.exe"))
-            Assert.EndsWith("OFPMDE.exe"" ""%1""", Value(HKCR, "OfpMde.3.File\Shell\Open\Command", ""))
-            Assert.Equal("OFPMDE.exe", Value(HKCU, FileExts & ".sqm\OpenWithList", "a"))
+        Dim dlg As OFPMDE.frmUIOptions = Options(5)
+        M(dlg, "chkAssocSQM").Checked = True
+        Raise(dlg, "btnSaveExit_Click")
+        Assert.Equal("OfpMde.3.File", Value(HKCR, ".sqm", ""))
+        Assert.NotNull(Value(HKCR, ".sqm\OpenWithList\OFPMDE.exe"))
+        Assert.EndsWith("OFPMDE.exe"" ""%1""", Value(HKCR, "OfpMde.3.File\Shell\Open\Command", ""))
+        Assert.Equal("OFPMDE.exe", Value(HKCU, FileExts & ".sqm\OpenWithList", "a"))
 
-            dlg = Options(5)
-            Assert.True(M(dlg, "chkAssocSQM").Checked)
-            M(dlg, "chkAssocSQM").Checked = False
-            Raise(dlg, "btnSaveExit_Click")
-            Assert.Null(Value(HKCR, ".sqm"))
-        End Sub)
+        dlg = Options(5)
+        Assert.True(M(dlg, "chkAssocSQM").Checked)
+        M(dlg, "chkAssocSQM").Checked = False
+        Raise(dlg, "btnSaveExit_Click")
+        Assert.Null(Value(HKCR, ".sqm"))
     End Sub
 
     <Fact>
     Public Sub DefaultResetsThePanel_ExitLeavesTheSettingsAsTheyWere()
-        OnUI(Sub()
-            Dim dict As Scripting.DictionaryClass = StartUpTests.Field("KwdDictSQS").GetValue(Nothing)
-            Dim hint As String = dict.Item("HINT")
-            Dim dlg As OFPMDE.frmUIOptions = Options(4)
-            M(dlg, "rbQKMOneChar").Checked = True
-            Raise(dlg, "btnDefault_Click")
-            Assert.True(M(dlg, "rbQKMTwoChars").Checked)
-            M(dlg, "rbQKMDisabled").Checked = True
-            M(dlg, "chkFirstChar1").Checked = False
-            Raise(dlg, "btnExit_Click")
-            Assert.Equal(OFPMDE.QKM_STYLES.TWOCHARS, CType(M(UI, "QKMStyle"), OFPMDE.QKM_STYLES))
-            Assert.Equal(hint, dict.Item("HINT"))
-            Assert.True(UI.Font.GetHeight() > 0) 'the live font still measures (prints)
-            Assert.Null(Value(HKCU, Settings))
-        End Sub)
+        Dim dict As Scripting.DictionaryClass = StartUpTests.Field("KwdDictSQS").GetValue(Nothing)
+        Dim hint As String = dict.Item("HINT")
+        Dim dlg As OFPMDE.frmUIOptions = Options(4)
+        M(dlg, "rbQKMOneChar").Checked = True
+        Raise(dlg, "btnDefault_Click")
+        Assert.True(M(dlg, "rbQKMTwoChars").Checked)
+        M(dlg, "rbQKMDisabled").Checked = True
+        M(dlg, "chkFirstChar1").Checked = False
+        Raise(dlg, "btnExit_Click")
+        Assert.Equal(OFPMDE.QKM_STYLES.TWOCHARS, CType(M(UI, "QKMStyle"), OFPMDE.QKM_STYLES))
+        Assert.Equal(hint, dict.Item("HINT"))
+        Assert.True(UI.Font.GetHeight() > 0) 'the live font still measures (prints)
+        Assert.Null(Value(HKCU, Settings))
     End Sub
 
     <Fact>
     Public Sub SettingsPersist_TheNextStartReadsThemAndTheWindowPlace()
-        OnUI(Sub()
-            frame.SetBounds(30, 40, 700, 500)
-            Dim dlg As OFPMDE.frmUIOptions = Options(2)
-            M(dlg, "chkSHCommentsOnly").Checked = True
-            Raise(dlg, "btnSaveExit_Click")
-            Dim restart As New OFPMDE.CUIProperties
-            restart.LoadSettings()
-            Assert.True(M(restart, "SHCommentsOnly"))
-            Assert.Equal(frame.Size, M(restart, "MDIFrameSize"))
-            Assert.Equal(frame.Location, M(restart, "MDIFrameLocation"))
-        End Sub)
+        frame.SetBounds(30, 40, 700, 500)
+        Dim dlg As OFPMDE.frmUIOptions = Options(2)
+        M(dlg, "chkSHCommentsOnly").Checked = True
+        Raise(dlg, "btnSaveExit_Click")
+        Dim restart As New OFPMDE.CUIProperties
+        restart.LoadSettings()
+        Assert.True(M(restart, "SHCommentsOnly"))
+        Assert.Equal(frame.Size, M(restart, "MDIFrameSize"))
+        Assert.Equal(frame.Location, M(restart, "MDIFrameLocation"))
     End Sub
 
     <Fact>
     Public Sub AnotherProgramsAssociation_IsShownUnticked_KeptBesideOurs_AndHandedBack()
-        OnUI(Sub()
-            HKCR.CreateSubKey("OptTest.File").Close()
-            Using k As RegistryKey = HKCR.CreateSubKey(".csv") : k.SetValue("", "OptTest.File") : End Using
-            Dim shown As Boolean = False
-            For Each tick As Boolean In New Boolean() {False, True, False}
-                Dim dlg As OFPMDE.frmUIOptions = Options(5)
-                Assert.Equal(shown, M(dlg, "chkAssocCSV").Checked)
-                M(dlg, "chkAssocCSV").Checked = tick
-                Raise(dlg, "btnSaveExit_Click")
-                Assert.Equal(If(tick, "OfpMde.3.File", "OptTest.File"), Value(HKCR, ".csv", ""), ignoreCase:=True)
-                If tick Then Assert.NotNull(Value(HKCR, ".csv\OpenWithProgids\OptTest.File"))
-                shown = tick
-            Next
-        End Sub)
+        HKCR.CreateSubKey("OptTest.File").Close()
+        Using k As RegistryKey = HKCR.CreateSubKey(".csv") : k.SetValue("", "OptTest.File") : End Using
+        Dim shown As Boolean = False
+        For Each tick As Boolean In New Boolean() {False, True, False}
+            Dim dlg As OFPMDE.frmUIOptions = Options(5)
+            Assert.Equal(shown, M(dlg, "chkAssocCSV").Checked)
+            M(dlg, "chkAssocCSV").Checked = tick
+            Raise(dlg, "btnSaveExit_Click")
+            Assert.Equal(If(tick, "OfpMde.3.File", "OptTest.File"), Value(HKCR, ".csv", ""), ignoreCase:=True)
+            If tick Then Assert.NotNull(Value(HKCR, ".csv\OpenWithProgids\OptTest.File"))
+            shown = tick
+        Next
     End Sub
 
     <Fact>
     Public Sub SavedValuesOutsideTheirRange_AreReadBackAsTheDefaults()
-        OnUI(Sub()
-            Using k As RegistryKey = HKCU.CreateSubKey(Settings)
-                k.SetValue("Language", "fr")
-                k.SetValue("HelpSystem", "7")
-            End Using
-            UI.LoadSettings()
-            Assert.Equal("en", UI.Language)
-            Assert.EndsWith("comref.html", UI.ContextHelpFile)
-            Assert.True(M(Options(0), "rbENG").Checked)
-        End Sub)
+        Using k As RegistryKey = HKCU.CreateSubKey(Settings)
+            k.SetValue("Language", "fr")
+            k.SetValue("HelpSystem", "7")
+        End Using
+        UI.LoadSettings()
+        Assert.Equal("en", UI.Language)
+        Assert.EndsWith("comref.html", UI.ContextHelpFile)
+        Assert.True(M(Options(0), "rbENG").Checked)
     End Sub
 End Class
