@@ -231,6 +231,8 @@ Public Class EditorToolsTests
         Dim text As String = M(G("BISHelp"), "RTB").Text
         Assert.StartsWith("setDammage" & vbLf & vbLf & "Syntax : " & vbLf & vbTab & "unit setDammage damage", text)
         Assert.Contains("Example : " & vbLf & vbTab & "player setDammage 0.5", text)
+        box.SelectionStart = 2 : M(Doc, "mnucCH_Popup", Nothing, EventArgs.Empty) : explain.PerformClick()
+        Assert.StartsWith("player" & vbLf & vbLf & "Syntax : " & vbLf & vbTab & "player ", M(G("BISHelp"), "RTB").Text)
         GetType(OFPMDE.CUIProperties).GetField("HelpSystem", All).SetValue(G("UI"), OFPMDE.CUIProperties.HELP_SYSTEM.RUPRT)
         M(Doc, "mnucCH_Popup", Nothing, EventArgs.Empty)
         explain.PerformClick()
