@@ -826,7 +826,7 @@ Public Class frmFindReplace
                     'process as first block
                     Buffer.BlockCopy(m_FRI.CharBytes, lngBuffer, rbLargeBuffer, 0, rblmFindWhat)
                     If m_FRI.MatchCase AndAlso m_FRI.WholeWord Then
-                        If IsWordSeparator(m_FRI.CharBytes(lngBuffer + rblmFindWhat)) Then
+                        If lngBuffer + rblmFindWhat > rblmCount OrElse IsWordSeparator(m_FRI.CharBytes(lngBuffer + rblmFindWhat)) Then
                             If StrComp(m_FRI.FindWhat, New String(Enc.GetChars(rbLargeBuffer)), CompareMethod.Binary) = 0 Then
                                 Return lngBuffer
                             Else
@@ -838,7 +838,7 @@ Public Class frmFindReplace
                             lngBuffer += (rblmFindWhat - 1)
                         End If
                     ElseIf Not m_FRI.MatchCase AndAlso m_FRI.WholeWord Then
-                        If IsWordSeparator(m_FRI.CharBytes(lngBuffer + rblmFindWhat)) Then
+                        If lngBuffer + rblmFindWhat > rblmCount OrElse IsWordSeparator(m_FRI.CharBytes(lngBuffer + rblmFindWhat)) Then
                             If StrComp(m_FRI.FindWhat, New String(Enc.GetChars(rbLargeBuffer)), CompareMethod.Text) = 0 Then
                                 Return lngBuffer
                             Else
@@ -889,7 +889,7 @@ Public Class frmFindReplace
                     'process normal block
                     Buffer.BlockCopy(m_FRI.CharBytes, lngBuffer, rbLargeBuffer, 0, rblmFindWhat)
                     If m_FRI.MatchCase AndAlso m_FRI.WholeWord Then
-                        If IsWordSeparator(m_FRI.CharBytes(lngBuffer - 1)) AndAlso IsWordSeparator(m_FRI.CharBytes(lngBuffer + rblmFindWhat)) Then
+                        If IsWordSeparator(m_FRI.CharBytes(lngBuffer - 1)) AndAlso (lngBuffer + rblmFindWhat > rblmCount OrElse IsWordSeparator(m_FRI.CharBytes(lngBuffer + rblmFindWhat))) Then
                             If StrComp(m_FRI.FindWhat, New String(Enc.GetChars(rbLargeBuffer)), CompareMethod.Binary) = 0 Then
                                 Return lngBuffer
                             Else
@@ -899,7 +899,7 @@ Public Class frmFindReplace
                             lngBuffer += (rblmFindWhat - 1)
                         End If
                     ElseIf Not m_FRI.MatchCase AndAlso m_FRI.WholeWord Then
-                        If IsWordSeparator(m_FRI.CharBytes(lngBuffer - 1)) AndAlso IsWordSeparator(m_FRI.CharBytes(lngBuffer + rblmFindWhat)) Then
+                        If IsWordSeparator(m_FRI.CharBytes(lngBuffer - 1)) AndAlso (lngBuffer + rblmFindWhat > rblmCount OrElse IsWordSeparator(m_FRI.CharBytes(lngBuffer + rblmFindWhat))) Then
                             If StrComp(m_FRI.FindWhat, New String(Enc.GetChars(rbLargeBuffer)), CompareMethod.Text) = 0 Then
                                 Return lngBuffer
                             Else
@@ -985,7 +985,7 @@ Public Class frmFindReplace
                     'process as first block
                     Buffer.BlockCopy(m_FRI.CharBytes, lngBuffer - rblmFindWhat + 1, rbLargeBuffer, 0, rblmFindWhat)
                     If m_FRI.MatchCase AndAlso m_FRI.WholeWord Then
-                        If IsWordSeparator(m_FRI.CharBytes(lngBuffer + rblmFindWhat)) Then
+                        If lngBuffer + rblmFindWhat > rblmCount OrElse IsWordSeparator(m_FRI.CharBytes(lngBuffer + rblmFindWhat)) Then
                             If StrComp(m_FRI.FindWhat, New String(Enc.GetChars(rbLargeBuffer)), CompareMethod.Binary) = 0 Then
                                 Return lngBuffer
                             Else
@@ -995,7 +995,7 @@ Public Class frmFindReplace
                             lngBuffer -= (rblmFindWhat + 1)
                         End If
                     ElseIf Not m_FRI.MatchCase AndAlso m_FRI.WholeWord Then
-                        If IsWordSeparator(m_FRI.CharBytes(lngBuffer + rblmFindWhat)) Then
+                        If lngBuffer + rblmFindWhat > rblmCount OrElse IsWordSeparator(m_FRI.CharBytes(lngBuffer + rblmFindWhat)) Then
                             If StrComp(m_FRI.FindWhat, New String(Enc.GetChars(rbLargeBuffer)), CompareMethod.Text) = 0 Then
                                 Return lngBuffer
                             Else
@@ -1014,7 +1014,7 @@ Public Class frmFindReplace
                 ElseIf lngBuffer = rblmCount Then
                     Buffer.BlockCopy(m_FRI.CharBytes, lngBuffer - rblmFindWhat + 1, rbLargeBuffer, 0, rblmFindWhat)
                     If m_FRI.MatchCase AndAlso m_FRI.WholeWord Then
-                        If IsWordSeparator(m_FRI.CharBytes(lngBuffer - rblmFindWhat)) Then
+                        If lngBuffer < rblmFindWhat OrElse IsWordSeparator(m_FRI.CharBytes(lngBuffer - rblmFindWhat)) Then
                             If StrComp(m_FRI.FindWhat, New String(Enc.GetChars(rbLargeBuffer)), CompareMethod.Binary) = 0 Then
                                 Return lngBuffer
                             Else
@@ -1024,7 +1024,7 @@ Public Class frmFindReplace
                             lngBuffer -= (rblmFindWhat + 1)
                         End If
                     ElseIf Not m_FRI.MatchCase AndAlso m_FRI.WholeWord Then
-                        If IsWordSeparator(m_FRI.CharBytes(lngBuffer - rblmFindWhat)) Then
+                        If lngBuffer < rblmFindWhat OrElse IsWordSeparator(m_FRI.CharBytes(lngBuffer - rblmFindWhat)) Then
                             If StrComp(m_FRI.FindWhat, New String(Enc.GetChars(rbLargeBuffer)), CompareMethod.Text) = 0 Then
                                 Return lngBuffer
                             Else
@@ -1044,7 +1044,7 @@ Public Class frmFindReplace
                     'process normal block
                     Buffer.BlockCopy(m_FRI.CharBytes, lngBuffer - rblmFindWhat + 1, rbLargeBuffer, 0, rblmFindWhat)
                     If m_FRI.MatchCase AndAlso m_FRI.WholeWord Then
-                        If IsWordSeparator(m_FRI.CharBytes(lngBuffer + 1)) AndAlso IsWordSeparator(m_FRI.CharBytes(lngBuffer - rblmFindWhat)) Then
+                        If IsWordSeparator(m_FRI.CharBytes(lngBuffer + 1)) AndAlso (lngBuffer < rblmFindWhat OrElse IsWordSeparator(m_FRI.CharBytes(lngBuffer - rblmFindWhat))) Then
                             If StrComp(m_FRI.FindWhat, New String(Enc.GetChars(rbLargeBuffer)), CompareMethod.Binary) = 0 Then
                                 Return lngBuffer
                             Else
@@ -1054,7 +1054,7 @@ Public Class frmFindReplace
                             lngBuffer -= (rblmFindWhat + 1)
                         End If
                     ElseIf Not m_FRI.MatchCase AndAlso m_FRI.WholeWord Then
-                        If IsWordSeparator(m_FRI.CharBytes(lngBuffer + 1)) AndAlso IsWordSeparator(m_FRI.CharBytes(lngBuffer - rblmFindWhat)) Then
+                        If IsWordSeparator(m_FRI.CharBytes(lngBuffer + 1)) AndAlso (lngBuffer < rblmFindWhat OrElse IsWordSeparator(m_FRI.CharBytes(lngBuffer - rblmFindWhat))) Then
                             If StrComp(m_FRI.FindWhat, New String(Enc.GetChars(rbLargeBuffer)), CompareMethod.Text) = 0 Then
                                 Return lngBuffer
                             Else
@@ -1259,9 +1259,6 @@ Public Class frmFindReplace
             nFileCharDataListLastUboundWithoutOrig = (fsBuffer.Read(sFileCharDataList, 0, CInt(f.Length)) - 1)
         End If
 
-        ' An upper bound of 0, meaning a single-byte source, is treated as nothing to replace.
-        If nFileCharDataListLastUboundWithoutOrig = 0 Then Return False
-
         Dim nFindStringLen As Int32
         Dim nReplaceStringLen As Int32
         Dim sFindString() As Byte
@@ -1318,22 +1315,20 @@ Public Class frmFindReplace
 
                 If m_FRI.WholeWord Then
                     ' bPrevFound marks that the candidate starts the text or the byte before it
-                    ' is a separator; it is reset after every candidate.
+                    ' is a separator; it is reset after every candidate. The end of the text
+                    ' separates too.
                     If (nCurrentPosition = 0) OrElse (IsWordSeparator(sFileCharDataList(nCurrentPosition - 1))) Then bPrevFound = True
-                    If bPrevFound AndAlso (nCurrentPosition < nFileCharDataListLastUboundWithoutOrig) AndAlso (IsWordSeparator(sFileCharDataList(nCurrentPosition + nFindStringLen))) Then
+                    If bPrevFound AndAlso (nCurrentPosition + nFindStringLen <= nFileCharDataListLastUboundWithoutOrig + 1) AndAlso ((nCurrentPosition + nFindStringLen > nFileCharDataListLastUboundWithoutOrig) OrElse IsWordSeparator(sFileCharDataList(nCurrentPosition + nFindStringLen))) Then
                         Enc.GetChars(sFileCharDataList, nCurrentPosition, nFindStringLen, sCharString, 0)
                         If StrComp(New String(sCharString), m_FRI.FindWhat, StringComparision) = 0 Then
                             bFound = True
                         End If
-                    ElseIf (nCurrentPosition = nFileCharDataListLastUboundWithoutOrig) AndAlso _
-                                StrComp(Chr(sFileCharDataList(nCurrentPosition)), Chr(sFindString(0)), StringComparision) = 0 Then
-                        bFound = True
                     End If
                     bPrevFound = False
                 Else
-                    ' Without Whole word, a candidate that would reach the end of the buffer ends
-                    ' the scan.
-                    If nCurrentPosition + nFindStringLen >= (nFileCharDataListLastUboundWithoutOrig + 1) Then
+                    ' Without Whole word, a candidate that would run past the end of the buffer
+                    ' ends the scan.
+                    If nCurrentPosition + nFindStringLen > (nFileCharDataListLastUboundWithoutOrig + 1) Then
                         Exit For
                     Else
                         Enc.GetChars(sFileCharDataList, nCurrentPosition, nFindStringLen, sCharString, 0)
@@ -1470,14 +1465,14 @@ Public Class frmFindReplace
     End Sub
 
     ''' <summary>
-    ''' Treats each byte as one character. ASCII digits and letters and the ranges 80-A1 and C0-FF
-    ''' count as word bytes. Everything else separates words, including space, '_' and '-'.
+    ''' Treats each byte as one character. ASCII digits, letters and '_' and the ranges 80-A1 and
+    ''' C0-FF count as word bytes. Everything else separates words, including space and '-'.
     ''' </summary>
     Private Function IsWordSeparator(ByVal OneByte As Byte) As Boolean
         Select Case OneByte
             Case &H30 To &H39 'numbers
                 Return False
-            Case &H41 To &H5A 'letters
+            Case &H41 To &H5A, &H5F 'letters, underscore
                 Return False
             Case &H61 To &H7A 'lowercase letters
                 Return False

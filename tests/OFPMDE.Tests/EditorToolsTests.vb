@@ -107,6 +107,21 @@ Public Class EditorToolsTests
     End Sub
 
     <Fact>
+    Public Sub WholeWordFind_FindsTheWordThatEndsTheText()
+        Dim box As SHEditBox.RTB = Open("e.sqs", "_v = 1" & vbCrLf & "hint alpha")
+        Find("alpha", "rbFromStart", True)
+        Assert.Equal(12, box.SelectionStart)
+    End Sub
+
+    <Fact>
+    Public Sub WholeWordFindUp_FindsTheWordThatStartsTheText()
+        Dim box As SHEditBox.RTB = Open("u.sqs", "alpha = 1" & vbCrLf)
+        box.Select(8, 0)
+        Find("alpha", "rbUp", True)
+        Assert.Equal(5, box.SelectionLength)
+    End Sub
+
+    <Fact>
     Public Sub ReplaceAndReplaceAll_ChangeTheDocument()
         Dim box As SHEditBox.RTB = Open("r.sqs", "a = 1" & vbCrLf & "b = a" & vbCrLf & "c = a" & vbCrLf)
         Dim dlg As Form = Find("a", "rbFromStart", True)
@@ -116,6 +131,29 @@ Public Class EditorToolsTests
         Assert.StartsWith("x = 1" & vbLf & "b = a", box.Text)
         M(dlg, "btnReplaceAll").PerformClick()
         Assert.Equal("x = 1" & vbLf & "b = x" & vbLf & "c = x" & vbLf, box.Text)
+    End Sub
+
+    <Fact>
+    Public Sub ReplaceAll_ReachesTheLastByte()
+        Dim box As SHEditBox.RTB = Open("l.sqs", "a = b" & vbCrLf & "c = b")
+        Dim dlg As Form = Find("b", "rbFromStart")
+        M(dlg, "btnChoiceReplace_MouseDown", M(dlg, "btnChoiceReplace"), Nothing)
+        M(dlg, "cmbReplace").Text = "x"
+        M(dlg, "btnReplaceAll").PerformClick()
+        Assert.Equal("a = x" & vbLf & "c = x", box.Text)
+        box = Open("o.sqs", "b")
+        M(dlg, "btnReplaceAll").PerformClick()
+        Assert.Equal("x", box.Text)
+    End Sub
+
+    <Fact>
+    Public Sub WholeWordReplaceAll_KeepsNamesWithAnUnderscore()
+        Dim box As SHEditBox.RTB = Open("n.sqs", "_unit = 1; unit2 = _unit; unit")
+        Dim dlg As Form = Find("unit", "rbFromStart", True)
+        M(dlg, "btnChoiceReplace_MouseDown", M(dlg, "btnChoiceReplace"), Nothing)
+        M(dlg, "cmbReplace").Text = "man"
+        M(dlg, "btnReplaceAll").PerformClick()
+        Assert.Equal("_unit = 1; unit2 = _unit; man", box.Text)
     End Sub
 
     <Fact>
