@@ -44,6 +44,16 @@ Public Class CPPParserTests
     End Sub
 
     <Fact>
+    Public Sub NegativeNumbers_AreValues()
+        Dim oNode As ClassNode = ParseText("class A { idc = -1; offset = -0.25; };").Nodes("A")
+
+        Assert.Equal(ITEM_SUBTYPES.SIGNED_INT, oNode.Items(1).Value.Type)
+        Assert.Equal(-1, oNode.Items(1).Value.Value)
+        Assert.Equal(ITEM_SUBTYPES.SINGLE, oNode.Items(2).Value.Type)
+        Assert.Equal(-0.25F, oNode.Items(2).Value.Value)
+    End Sub
+
+    <Fact>
     Public Sub Arrays_AndNestedArrays_AreArrayElements()
         Dim oNode As ClassNode = ParseText("class A { list[] = {1, ""two"", {3,4.5}}; none[] = {}; };").Nodes("A")
 
@@ -72,11 +82,13 @@ Public Class CPPParserTests
 
     <Fact>
     Public Sub ForbiddenCharInName_DropsThatDeclaration()
-        Dim oRoot As ClassNode = ParseText("#define B@D 1" & vbLf & "class A { x^ = 1; y = B@D; };" & vbLf & "class C1 { z = 3; };" & vbLf)
+        Dim oRoot As ClassNode = ParseText("#define B@D 1" & vbLf & "class A { x^ = 1; y = B@D; };" & vbLf & _
+            "class Item0 { count2 = 3; };" & vbLf & "class 1C { z = 4; };" & vbLf)
 
-        Assert.Equal(New String() {"A"}, oRoot.Nodes.AllNames())
+        Assert.Equal(New String() {"A", "Item0"}, oRoot.Nodes.AllNames())
         Assert.Equal(New String() {"y"}, oRoot.Nodes("A").Items.AllNames())
         Assert.Equal(ITEM_SUBTYPES.NOT_SET, oRoot.Nodes("A").Items(1).Value.Type)
+        Assert.Equal(New String() {"count2"}, oRoot.Nodes("Item0").Items.AllNames())
     End Sub
 
     <Fact>

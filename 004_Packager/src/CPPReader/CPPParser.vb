@@ -221,7 +221,7 @@ Public Class CPPParser
         Range.cpMin = m_iPosition
 
         ' The kind of value is chosen by its first byte: a quote gives STRING, "{" gives ARRAY, a
-        ' letter gives SIGNED_INT and a digit is checked by RangeIsIntOrFloat.
+        ' letter gives SIGNED_INT and a digit or a leading minus is checked by RangeIsIntOrFloat.
         If m_BytesIN(m_iPosition) = Convert.ToByte(""""c) Then
             nValueType = ITEM_SUBTYPES.STRING
         ElseIf m_BytesIN(m_iPosition) = Convert.ToByte("{"c) Then
@@ -233,10 +233,11 @@ Public Class CPPParser
 
                     nValueType = ITEM_SUBTYPES.SIGNED_INT
 
-                Case Convert.ToByte("0"c) To Convert.ToByte("9"c)
+                Case Convert.ToByte("0"c) To Convert.ToByte("9"c), Convert.ToByte("-"c)
 
                     ' A numeric literal is the word at the cursor, and its last byte becomes the
-                    ' inclusive end of Range.
+                    ' inclusive end of Range; a leading minus stays out of Range.
+                    If m_BytesIN(m_iPosition) = Convert.ToByte("-"c) Then Range.cpMin += 1
                     oValue = Val(System.Text.Encoding.Default.GetString(GetWordBytes()))
                     m_iPosition -= 1
                     Range.cpMax = m_iPosition
@@ -341,8 +342,8 @@ Public Class CPPParser
 
     ''' <summary>
     ''' Returns True at the first forbidden byte and False at the first separator or colon, so bytes
-    ''' after the terminator never count. Letters, "_" and "!" to "/" pass. For example "MAX_LEN "
-    ''' passes, while "A1 " fails at "1".
+    ''' after the terminator never count. Letters, "_", "!" to "/" and digits after the first byte
+    ''' pass. For example "MAX_LEN " and "A1 " pass, while "1A " fails at "1".
     ''' </summary>
     Private Function RangeContainsRestrictedChar(ByVal Rng As CHARRANGE) As Boolean
         Dim i As Integer
@@ -351,13 +352,14 @@ Public Class CPPParser
             ' Cases are tested in order. ":" lies between "9" and ";", so it reaches only the
             ' terminator case.
             Select Case m_BytesIN(i)
-                Case Convert.ToByte("0"c) To Convert.ToByte("9"c), _
-                    Convert.ToByte(";"c) To Convert.ToByte("@"c), _
+                Case Convert.ToByte("0"c) To Convert.ToByte("9"c)
+                    If i = Rng.cpMin Then Return True
+                Case Convert.ToByte(";"c) To Convert.ToByte("@"c), _
                     Convert.ToByte("["c) To Convert.ToByte("^"c), _
                     Convert.ToByte("`"c), _
                     Convert.ToByte("{"c) To Convert.ToByte(255)
 
-                    'contains digit or other forbiden char
+                    'contains a forbiden char
 
                     Return True
                 Case Is < Convert.ToByte("!"c), _
