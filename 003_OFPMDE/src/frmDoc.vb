@@ -802,7 +802,7 @@ Public Class frmDoc
                 Try
                     ' Without a keyword, the command reference page in the startup folder's
                     ' Help folder is opened. If that fails, the user sees the error text.
-                    System.Diagnostics.Process.Start(Application.StartupPath + "\Help\ComRef\comref.html")
+                    OpenDocument(Application.StartupPath + "\Help\ComRef\comref.html")
                 Catch ex As Exception
                     MsgBox(ex.Message, MsgBoxStyle.OkOnly Or MsgBoxStyle.Exclamation, "OFPMDE")
                 End Try

@@ -155,7 +155,7 @@ Partial Public Class frmMain
 		Try
 			' A missing help file or missing file association raises an exception, and its message
 			' is shown to the user.
-			System.Diagnostics.Process.Start(Application.StartupPath & "\Help\" & "OFPEditorHelpCZ.chm")
+			OpenDocument(Application.StartupPath & "\Help\" & "OFPEditorHelpCZ.chm")
 		Catch ex As Exception
 			MsgBox(ex.Message, MsgBoxStyle.Exclamation, "OFPMDE")
 		End Try
@@ -165,7 +165,7 @@ Partial Public Class frmMain
 	Private Sub mnuHelpBIS_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuHelpBIS.Click
 		
 		Try
-			System.Diagnostics.Process.Start(Application.StartupPath & "\Help\ComRef\comref.html")
+			OpenDocument(Application.StartupPath & "\Help\ComRef\comref.html")
 		Catch ex As Exception
 			MsgBox(ex.Message, MsgBoxStyle.Exclamation, "OFPMDE")
 		End Try
@@ -177,9 +177,9 @@ Partial Public Class frmMain
 		Try
 			' Every language other than "cs" gets the English help file.
 			If UI.Language.CompareTo("cs") = 0 Then
-				System.Diagnostics.Process.Start(Application.StartupPath & "\Help\OfpMdeCS.chm")
+				OpenDocument(Application.StartupPath & "\Help\OfpMdeCS.chm")
 			Else
-				System.Diagnostics.Process.Start(Application.StartupPath & "\Help\OfpMdeEN.chm")
+				OpenDocument(Application.StartupPath & "\Help\OfpMdeEN.chm")
 			End If
 		Catch ex As Exception
 			MsgBox(ex.Message, MsgBoxStyle.Exclamation, "OFPMDE")

@@ -138,6 +138,16 @@ Module modGlb
         End Select
     End Function
 
+    ' Hands a document to the desktop. Mono's shell execute does not pass a document on to xdg-open,
+    ' so there it is called itself.
+    Public Sub OpenDocument(ByVal sFile As String)
+        If Type.GetType("Mono.Runtime") Is Nothing Then
+            System.Diagnostics.Process.Start(sFile)
+        Else
+            System.Diagnostics.Process.Start("xdg-open", """" & sFile.Replace("\"c, "/"c) & """")
+        End If
+    End Sub
+
     Public Sub OpenExternalyHandledFile(ByVal fi As System.IO.FileInfo)
         Try
             Dim sProgramPath As String

@@ -93,4 +93,24 @@ Public Class ToolsTests
         t.Abort()
         Assert.Equal(New String() {Path.Combine(AppDir, "PBOManager.exe"), sDir}, args.Skip(1))
     End Sub
+
+    <Fact>
+    Public Sub HelpMenu_HandsTheCommandReferenceToTheDesktop()
+        ' The desktop's opener, xdg-open, is here a script on PATH that waits to be ended.
+        Dim sBin As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Directory.CreateDirectory(sBin)
+        File.WriteAllText(Path.Combine(sBin, "xdg-open"), "#!/bin/sh" & vbLf & "sleep 30" & vbLf)
+        Process.Start("chmod", "+x " & Path.Combine(sBin, "xdg-open")).WaitForExit()
+        Dim sPath As String = Environment.GetEnvironmentVariable("PATH")
+        Environment.SetEnvironmentVariable("PATH", sBin & ":" & sPath)
+        Try
+            Click(NewFrame(), "mnuHelpBIS_Click")
+            ' The page is asked for in the program's folder; the test host's is elsewhere, so it is
+            ' read from the test's folder, which holds it as bin/ does.
+            Assert.Equal(Path.Combine(Application.StartupPath, "Help/ComRef/comref.html"), EndChild("xdg-open").Last())
+            Assert.Contains("<html", File.ReadAllText(Path.Combine(AppDir, "Help/ComRef/comref.html")))
+        Finally
+            Environment.SetEnvironmentVariable("PATH", sPath)
+        End Try
+    End Sub
 End Class
