@@ -117,14 +117,17 @@ Public Class OptionsTests
     End Function
 
     <Fact>
-    Public Sub Languages_MenusShowTheChosenLanguageFallingBackToEnglish()
+    Public Sub Languages_MenusShowTheChosenLanguage_AndEnglishComesBack()
         Dim dlg As OFPMDE.frmUIOptions = Options(0)
         M(dlg, "rbCZ").Checked = True
         M(dlg, "rbHelpCZ").Checked = True
-        M(frame, "mnuFile").Text = ""
         Raise(dlg, "btnSaveExit_Click")
         Assert.Equal("cs", Value(HKCU, Settings, "Language"))
         Assert.EndsWith("OFPEditorHelpCZ.chm", UI.ContextHelpFile)
+        Assert.Equal("&Soubor", M(frame, "mnuFile").Text)
+        dlg = Options(0)
+        M(dlg, "rbENG").Checked = True
+        Raise(dlg, "btnSaveExit_Click")
         Assert.Equal("&File", M(frame, "mnuFile").Text)
     End Sub
 
