@@ -341,10 +341,12 @@ Public Class Windows
 
     ''' <summary>
     ''' Draws the text with the selected font and colour, its top left at x, y, the way Mono's text
-    ''' boxes draw theirs (typographic DrawString); OPAQUE mode fills behind it in white.
+    ''' boxes draw theirs (typographic DrawString); OPAQUE mode fills behind it in white. Mono hands the
+    ''' text over in UTF-8, so c (ANSI bytes, one a character) counts characters.
     ''' </summary>
     Public Shared Function TextOutA(ByVal hdc As Integer, ByVal x As Integer, ByVal y As Integer, ByVal lpString As IntPtr, ByVal c As Integer) As Long
-        Dim dc As DC = CType(Objects(hdc), DC), s As String = Marshal.PtrToStringAnsi(lpString, c)
+        Dim dc As DC = CType(Objects(hdc), DC), s As String = Marshal.PtrToStringAnsi(lpString)
+        s = s.Substring(0, Math.Min(c, s.Length))
         If dc.Mode = 2 Then dc.G.FillRectangle(Brushes.White, New RectangleF(New PointF(x, y), dc.G.MeasureString(s, SelectedFont(dc), New PointF(x, y), StringFormat.GenericTypographic)))
         Using b As New SolidBrush(ColorTranslator.FromWin32(dc.Color))
             dc.G.DrawString(s, SelectedFont(dc), b, x, y, StringFormat.GenericTypographic)
