@@ -92,6 +92,23 @@ Public Class DebugConsoleManagerTests
         Assert.Contains("STR_DC_", Read("stringtable.csv.dc_uninst.bak"))
     End Sub
 
+    ' Run under the README's ISO-8859-1 locale: Encoding.Default is then Windows-1252, as on a western Windows.
+    <Fact>
+    Public Sub InstallUninstall_KeepsTheUsersBytes()
+        Dim latin1 As Text.Encoding = Text.Encoding.GetEncoding(28591)
+        Dim desc As String = "onLoadMission = ""Grüße aus München"";" & vbLf
+        Dim table As String = "LANGUAGE, English, German, Czech, COMMENT" & vbLf & "STR_MY_HELLO, Hello, Grüß Gott, Dobrý den, greeting" & vbLf
+        File.WriteAllBytes(Path.Combine(m_Miss, "description.ext"), latin1.GetBytes(desc))
+        File.WriteAllBytes(Path.Combine(m_Miss, "stringtable.csv"), latin1.GetBytes(table))
+        Run(m_Miss, Sub(f)
+                        Click(f, "btnInstall")
+                        Assert.Equal(ST_DC_UNINSTALL_OK(gnLang), Click(f, "btnUninstall"))
+                    End Sub)
+        ' Byte for byte, with no BOM in front; uninstall leaves only empty lines behind.
+        Assert.Equal(desc, latin1.GetString(File.ReadAllBytes(Path.Combine(m_Miss, "description.ext"))).TrimEnd(ChrW(10)) & vbLf)
+        Assert.Equal(table, latin1.GetString(File.ReadAllBytes(Path.Combine(m_Miss, "stringtable.csv"))).TrimEnd(ChrW(10)) & vbLf)
+    End Sub
+
     <Fact>
     Public Sub MissingMissionFolder_LeavesTheButtonsOff()
         Run(Path.Combine(m_Miss, "gone"), Sub(f)
