@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Text.RegularExpressions
 Imports System.Windows.Forms
 Imports Xunit
 
@@ -122,6 +123,27 @@ Public Class FileJobsTests
         Ide.Click(frame, "mnuFilePrint")
         Assert.Equal("p.sqs", pd.DocumentName)
         Assert.Equal(Drawing.Printing.PrintRange.Selection, pd.PrinterSettings.PrintRange)
+    End Sub
+
+    ' Needs the README's PDF printer: cups-pdf writes the job to ~/PDF of the user's passwd entry (the tests' HOME is their registry).
+    <Fact>
+    Public Sub Print_WritesThePdfOfTheDocumentOnTheDefaultPrinter()
+        Ide.Run("modFileHandler", "FileOpen", Script("pdf.sqs", "hint _a" & vbCrLf & "exit" & vbCrLf), True)
+        Dim pdfs As String = File.ReadAllLines("/etc/passwd").First(Function(l) l.StartsWith(Environment.UserName & ":")).Split(":"c)(5) & "/PDF"
+        Dim since As Date = Now, bbox As String = ""
+        Ide.OnModal(Sub(f) CType(f.AcceptButton, Button).PerformClick())
+        Ide.Click(frame, "mnuFilePrint")
+        Do Until bbox.Contains("Exit") OrElse Now > since.AddSeconds(30)
+            Threading.Thread.Sleep(300)
+            For Each pdf As String In If(Directory.Exists(pdfs), Directory.GetFiles(pdfs, "*.pdf"), {})
+                If File.GetLastWriteTime(pdf) >= since Then bbox = Process.Start(New ProcessStartInfo("pdftotext", "-bbox """ & pdf & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True}).StandardOutput.ReadToEnd()
+            Next
+        Loop
+        ' One page with the text, the first word near the top left corner: the handler's 0.1 inch margins, not the default inch.
+        Assert.Equal(1, Regex.Matches(bbox, "<page ").Count)
+        Assert.Equal("Hint _a Exit", String.Join(" ", Regex.Matches(bbox, ">([^<]*)</word>").Cast(Of Match).Select(Function(w) w.Groups(1).Value)))
+        Dim first As Match = Regex.Match(bbox, "<word xMin=""([\d.]+)"" yMin=""([\d.]+)""")
+        Assert.True(CDbl(first.Groups(1).Value) < 36 AndAlso CDbl(first.Groups(2).Value) < 36, first.Value)
     End Sub
 
     <Fact>
