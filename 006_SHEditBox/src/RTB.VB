@@ -142,7 +142,7 @@ Public NotInheritable Class RTB
     Private Declare Function SendMessage Lib "user32.dll" Alias "SendMessageA" (ByVal hwnd As IntPtr, ByVal wMsg As Int32, ByRef wParam As RTB.GETTEXTLENGTHEX, ByVal lParam As Int32) As Integer
     Private Declare Function SendMessage Lib "user32.dll" Alias "SendMessageA" (ByVal hwnd As IntPtr, ByVal wMsg As Int32, ByVal wParam As Int32, ByRef lParam As CHARRANGE) As Integer
     Private Declare Function SendMessage Lib "user32.dll" Alias "SendMessageA" (ByVal hwnd As IntPtr, ByVal wMsg As Int32, ByRef wParam As POINTL, ByVal lParam As Int32) As Integer
-    Private Declare Function SendMessage Lib "user32.dll" Alias "SendMessageA" (ByVal hwnd As IntPtr, ByVal wMsg As Int32, ByRef wParam As GETTEXTEX, ByVal lParam As String) As Integer
+    Private Declare Function SendMessage Lib "user32.dll" Alias "SendMessageA" (ByVal hwnd As IntPtr, ByVal wMsg As Int32, ByRef wParam As GETTEXTEX, ByVal lParam() As Byte) As Integer
     Private Declare Function SendMessage Lib "user32.dll" Alias "SendMessageA" (ByVal hwnd As IntPtr, ByVal wMsg As Int32, ByRef wParam As SETTEXTEX, ByVal lParam As String) As Integer
     Private Declare Function SendMessage Lib "user32.dll" Alias "SendMessageA" (ByVal hwnd As IntPtr, ByVal wMsg As Int32, ByVal wParam As Int32, ByVal lParam As String) As Integer
     Private Declare Function SendMessage Lib "user32.dll" Alias "SendMessageA" (ByVal hwnd As IntPtr, ByVal wMsg As Int32, ByVal wParam As Int32, ByRef lParam As POINTL) As Integer
@@ -379,19 +379,15 @@ Public NotInheritable Class RTB
 
     Public Sub SaveFile(ByVal path As String)
         Dim TextEx As New GETTEXTEX
-        Dim sbuf As String
         Dim buf() As Byte
 
         TextEx.cb = GetTextLen(True)
         TextEx.flags = GTL_USECRLF
         TextEx.codepage = CP_ACP
 
-        sbuf = New String(vbNullChar, TextEx.cb)
         ReDim buf(TextEx.cb - 1)
 
-        SendMessage(Handle(), EM_GETTEXTEX, TextEx, sbuf)
-
-        Enc.GetBytes(sbuf.ToCharArray, 0, TextEx.cb, buf, 0)
+        SendMessage(Handle(), EM_GETTEXTEX, TextEx, buf)
         Try
             Dim stream As IO.FileStream
             stream = New System.IO.FileStream(path, IO.FileMode.OpenOrCreate, IO.FileAccess.Write, IO.FileShare.None)
@@ -921,12 +917,8 @@ Public NotInheritable Class RTB
         TextEx.flags = GT_DEFAULT
         TextEx.codepage = CP_ACP
 
-        Dim sbuf As String = New String(vbNullChar, TextEx.cb)
-        SendMessage(Handle(), EM_GETTEXTEX, TextEx, sbuf)
-
         ReDim m_CharBytes(TextEx.cb - 1)
-
-        Enc.GetBytes(sbuf.ToCharArray, 0, TextEx.cb, m_CharBytes, 0)
+        SendMessage(Handle(), EM_GETTEXTEX, TextEx, m_CharBytes)
         GetComments()
         Return m_iTextLen
 

@@ -77,6 +77,18 @@ Public Class FileJobsTests
         Assert.Equal(p2, Ide.Doc().FilePath & Ide.Doc().FileName)
     End Sub
 
+    ' Under the README's locale, where Encoding.Default is Windows-1252 as on a western Windows.
+    <Fact>
+    Public Sub OpenAndSave_KeepTheBytesOfLettersAbove127()
+        Dim bytes() As Byte = {&H5F, &H73, &H20, &H3D, &H20, &H22, &HFC, &HDF, &HE8, &H22, &H3B, &HD, &HA}
+        Dim p As String = Path.Combine(dir, "de.sqf")
+        File.WriteAllBytes(p, bytes)
+        Ide.Run("modFileHandler", "FileOpen", p, True)
+        Ide.Doc().RTB.SelectedText = " "
+        Ide.Click(frame, "mnuFileSave")
+        Assert.Equal(New Byte() {&H20}.Concat(bytes), File.ReadAllBytes(p))
+    End Sub
+
     <Fact>
     Public Sub CloseButton_AsksBeforeClosingAChangedDocument()
         Ide.Run("modFileHandler", "FileOpen", Script("a.sqs", "~1" & vbCrLf), True)
