@@ -430,7 +430,7 @@ CompressionEnd:
 
             Me.m_bwPBO.Write(enc.GetBytes("Encoded".ToCharArray))
             Me.m_bwPBO.Write(CByte(0)) 'string terminator
-            Me.m_bwPBO.Write(enc.GetBytes("by ZenveRio®  ".ToCharArray))
+            Me.m_bwPBO.Write(enc.GetBytes("by ZenveRio®   ".ToCharArray))
             Me.m_bwPBO.Write(CShort(0)) ' a double-null to finish everything off
 
             m_iHeaderLen = 46
