@@ -956,7 +956,7 @@ Public Class frmFindReplace
             If IsNothing(m_FRI.CharBytes) Then Return -1
 
             rblmCount = m_FRI.CharBytes.GetUpperBound(0)
-            For lngBuffer = m_FRI.StartPosition To 0 Step -1
+            For lngBuffer = Math.Min(m_FRI.StartPosition, rblmCount) To 0 Step -1
                 lngLast = lngBuffer
                 If bFirstLower Then
                     lngBuffer = Array.LastIndexOf(m_FRI.CharBytes, bFirstChar, lngBuffer)
@@ -1018,20 +1018,20 @@ Public Class frmFindReplace
                             If StrComp(m_FRI.FindWhat, New String(Enc.GetChars(rbLargeBuffer)), CompareMethod.Binary) = 0 Then
                                 Return lngBuffer
                             Else
-                                lngBuffer -= (rblmFindWhat + 1)
+                                lngBuffer -= (rblmFindWhat - 1)
                             End If
                         Else
-                            lngBuffer -= (rblmFindWhat + 1)
+                            lngBuffer -= (rblmFindWhat - 1)
                         End If
                     ElseIf Not m_FRI.MatchCase AndAlso m_FRI.WholeWord Then
                         If lngBuffer < rblmFindWhat OrElse IsWordSeparator(m_FRI.CharBytes(lngBuffer - rblmFindWhat)) Then
                             If StrComp(m_FRI.FindWhat, New String(Enc.GetChars(rbLargeBuffer)), CompareMethod.Text) = 0 Then
                                 Return lngBuffer
                             Else
-                                lngBuffer -= (rblmFindWhat + 1)
+                                lngBuffer -= (rblmFindWhat - 1)
                             End If
                         Else
-                            lngBuffer -= (rblmFindWhat + 1)
+                            lngBuffer -= (rblmFindWhat - 1)
                         End If
                     ElseIf m_FRI.MatchCase AndAlso Not m_FRI.WholeWord Then
                         If CompareArrays(rbFindWhat, rbLargeBuffer) Then Return lngBuffer
@@ -1048,20 +1048,20 @@ Public Class frmFindReplace
                             If StrComp(m_FRI.FindWhat, New String(Enc.GetChars(rbLargeBuffer)), CompareMethod.Binary) = 0 Then
                                 Return lngBuffer
                             Else
-                                lngBuffer -= (rblmFindWhat + 1)
+                                lngBuffer -= (rblmFindWhat - 1)
                             End If
                         Else
-                            lngBuffer -= (rblmFindWhat + 1)
+                            lngBuffer -= (rblmFindWhat - 1)
                         End If
                     ElseIf Not m_FRI.MatchCase AndAlso m_FRI.WholeWord Then
                         If IsWordSeparator(m_FRI.CharBytes(lngBuffer + 1)) AndAlso (lngBuffer < rblmFindWhat OrElse IsWordSeparator(m_FRI.CharBytes(lngBuffer - rblmFindWhat))) Then
                             If StrComp(m_FRI.FindWhat, New String(Enc.GetChars(rbLargeBuffer)), CompareMethod.Text) = 0 Then
                                 Return lngBuffer
                             Else
-                                lngBuffer -= (rblmFindWhat + 1)
+                                lngBuffer -= (rblmFindWhat - 1)
                             End If
                         Else
-                            lngBuffer -= (rblmFindWhat + 1)
+                            lngBuffer -= (rblmFindWhat - 1)
                         End If
                     ElseIf m_FRI.MatchCase AndAlso Not m_FRI.WholeWord Then
                         If CompareArrays(rbFindWhat, rbLargeBuffer) Then

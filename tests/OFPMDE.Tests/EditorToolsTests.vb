@@ -122,6 +122,22 @@ Public Class EditorToolsTests
     End Sub
 
     <Fact>
+    Public Sub FindUp_FromAfterTheLastByte()
+        Dim box As SHEditBox.RTB = Open("z.sqs", "hint 1" & vbCrLf)
+        box.Select(box.TextLength, 0)
+        Find("hint", "rbUp")
+        Assert.Equal(4, box.SelectionLength)
+    End Sub
+
+    <Fact>
+    Public Sub WholeWordFindUp_PassesALongerWordToTheOneBefore()
+        Dim box As SHEditBox.RTB = Open("x.sqs", "alpha alphax" & vbCrLf)
+        box.Select(12, 0)
+        Find("alpha", "rbUp", True)
+        Assert.Equal(0, box.SelectionStart)
+    End Sub
+
+    <Fact>
     Public Sub ReplaceAndReplaceAll_ChangeTheDocument()
         Dim box As SHEditBox.RTB = Open("r.sqs", "a = 1" & vbCrLf & "b = a" & vbCrLf & "c = a" & vbCrLf)
         Dim dlg As Form = Find("a", "rbFromStart", True)
