@@ -373,6 +373,8 @@ Partial Public Class frmMain
 				Exit Sub
 			ElseIf response = MsgBoxResult.Yes Then
 				CloseAllDocs(True)
+				' A Save As cancelled there keeps the application open.
+				If IsAnyDocChanged() Then e.Cancel = True : Exit Sub
 			End If
 		Else
 			If UI.VerifyClosingApp Then
@@ -510,6 +512,8 @@ Partial Public Class frmMain
         Dim enc As Encoding = System.Text.Encoding.Default
         Dim JobName As String
         Dim pd As PrintDocument
+
+        If Not IsAnyDocOpen() Then Exit Sub
 
         'get file name as default jobname
         JobName = Docs(giCurDoc).FileName

@@ -221,7 +221,7 @@ Partial Public Class frmMain
 				Exit Sub
 				
 			Case tbBtnFileSave.Tag
-				FileSave(-1)
+				If IsAnyDocOpen() Then FileSave(-1)
 				Exit Sub
 				
 			Case tbBtnProjNew.Tag
@@ -237,13 +237,11 @@ Partial Public Class frmMain
 				Exit Sub
 				
 			Case tbBtnCopy.Tag
-				' Copy and Paste from the toolbar do not check IsAnyDocOpen the way the Edit menu
-				' does.
-				Docs(giCurDoc).RTB.Copy()
+				If IsAnyDocOpen() Then Docs(giCurDoc).RTB.Copy()
 				Exit Sub
 				
 			Case tbBtnPaste.Tag
-				Docs(giCurDoc).RTB.Paste()
+				If IsAnyDocOpen() Then Docs(giCurDoc).RTB.Paste()
 				Exit Sub
 				
 			Case tbBtnFind.Tag

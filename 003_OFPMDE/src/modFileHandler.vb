@@ -22,7 +22,7 @@ Module modFileHandler
                 Case SHEditBox.DOC_TYPES.SQF, SHEditBox.DOC_TYPES.SQS, _
                      SHEditBox.DOC_TYPES.FSM, SHEditBox.DOC_TYPES.HPP, _
                      SHEditBox.DOC_TYPES.INI, SHEditBox.DOC_TYPES.HTM, _
-                     SHEditBox.DOC_TYPES.CPP
+                     SHEditBox.DOC_TYPES.CPP, SHEditBox.DOC_TYPES.EXT
 
                     ' HPP files may still get a header template, but no code info.
                     If Not enmDocType = SHEditBox.DOC_TYPES.HPP Then
@@ -135,7 +135,7 @@ Module modFileHandler
                 ' HPP is left out, so opened HPP files never get code info.
                 Case SHEditBox.DOC_TYPES.SQF, SHEditBox.DOC_TYPES.SQS, _
                      SHEditBox.DOC_TYPES.FSM, SHEditBox.DOC_TYPES.INI, _
-                     SHEditBox.DOC_TYPES.CPP, SHEditBox.DOC_TYPES.HTM
+                     SHEditBox.DOC_TYPES.CPP, SHEditBox.DOC_TYPES.HTM, SHEditBox.DOC_TYPES.EXT
                     .HasCodeInfo = True
 
             End Select
@@ -255,10 +255,11 @@ Module modFileHandler
                 With Docs(iDocId)
                     If .RTB.Modified Then
                         mr = MsgBox(FormatMsg(GetRsc("MSG_Q_CHANGES_NOT_SAVED"), .FilePath & .FileName), MsgBoxStyle.YesNoCancel Or MsgBoxStyle.Question, GetRsc("APP_TITLE_SHORT"))
-                        ' Yes saves and then closes. No closes without saving. Only Cancel keeps
-                        ' the document open.
+                        ' Yes saves and then closes. No closes without saving. Cancel, here or in
+                        ' the Save As dialog, keeps the document open.
                         If mr = MsgBoxResult.Yes Then
                             FileSave(iDocId)
+                            If .RTB.Modified Then Return MsgBoxResult.Cancel
                         ElseIf mr = MsgBoxResult.Cancel Then
                             Return mr
                         End If
@@ -302,12 +303,13 @@ Module modFileHandler
             iStart = 0
             iEnd = Docs.GetUpperBound(0)
 
-            ' Every modified document is saved without a prompt. Untitled ones go through Save As.
-            ' No document is closed here.
+            ' Every modified document is saved without a prompt. Untitled ones go through Save As,
+            ' whose Cancel stops here. No document is closed here.
             For i = iStart To iEnd
                 If Not IsNothing(Docs(i)) Then
                     If Docs(i).RTB.Modified Then
                         Call FileSave(i)
+                        If Docs(i).RTB.Modified Then Exit Function
                     End If
                 End If
             Next

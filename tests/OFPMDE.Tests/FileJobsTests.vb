@@ -89,6 +89,50 @@ Public Class FileJobsTests
         Assert.Equal(0, Tabs().Count)
         Assert.Equal("~1" & vbCrLf, File.ReadAllText(Path.Combine(dir, "a.sqs")))
     End Sub
+
+    <Fact>
+    Public Sub SaveAsCancelled_KeepsTheChangedDocumentOpenOnCloseAndOnExit()
+        Ide.Click(frame, "mnuFileNewFileSQF")
+        Ide.Doc().RTB.SelectedText = "x"
+        ' Yes to the question, then Cancel in the Save As dialog.
+        Dim yesThenCancel As Action = Sub() Ide.OnModal(Sub(f)
+                                                             f.DialogResult = DialogResult.Yes
+                                                             Ide.OnModal(Sub(g) g.DialogResult = DialogResult.Cancel)
+                                                         End Sub)
+        yesThenCancel()
+        Ide.Click(Ide.G("TopFrame"), "btnClose")
+        Assert.Equal(1, Tabs().Count)
+        Dim closing As New System.ComponentModel.CancelEventArgs
+        yesThenCancel()
+        Ide.M(frame, "frmMain_Closing", frame, closing)
+        Assert.True(closing.Cancel)
+        Assert.True(Ide.Doc().RTB.Modified)
+    End Sub
+
+    <Fact>
+    Public Sub ExtFile_GetsItsHeaderAndKeepsItsClassesAcrossTabs()
+        Ide.Click(frame, "mnuFileNewFileEXT")
+        Assert.StartsWith("// Mission description", Ide.Doc().RTB.Text)
+        Ide.Run("modFileHandler", "FileOpen", Script("d.ext", "class A {};" & vbCrLf), True)
+        Do Until Ide.M(Ide.Doc(), "m_CIT") Is Nothing
+            Application.DoEvents()
+        Loop
+        Dim classes As TreeView = Ide.M(frame, "tvwStruct"), tab As TabControl = Ide.M(Ide.G("TopFrame"), "ctlTab")
+        Dim ext As Integer = tab.SelectedIndex
+        tab.SelectedIndex = 1 - ext
+        tab.SelectedIndex = ext
+        Assert.Equal("A", classes.Nodes(0).Text)
+    End Sub
+
+    <Fact>
+    Public Sub ToolbarSaveCopyPasteAndPrint_DoNothingWithoutADocument()
+        For Each b As String In {"tbBtnFileSave", "tbBtnCopy", "tbBtnPaste"}
+            Ide.M(frame, "ToolBar1_ButtonClick", Ide.M(frame, "ToolBar1"), New ToolBarButtonClickEventArgs(Ide.M(frame, b)))
+        Next
+        Ide.Click(frame, "mnuFilePrint")
+        Assert.Equal(0, Tabs().Count)
+    End Sub
+
     <Fact>
     Public Sub RecentFilesAndProjects_AreListedOpenedAndKeptForTheNextStart()
         Dim p As String = Script("r.sqs", "~1" & vbCrLf)
