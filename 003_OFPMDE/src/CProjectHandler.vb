@@ -527,7 +527,7 @@ Public Class CProjectHandler
                     e.Node.EndEdit(True)
                 Else
                     e.Node.Tag = sEP.Tag & "\" & e.Label
-                    Directory.CreateDirectory(e.Node.Tag)
+                    Directory.Move(sEP.Tag & "\" & e.Node.Text, e.Node.Tag)
                     e.Node.EndEdit(False)
                 End If
             ElseIf e.Label IsNot Nothing AndAlso e.Label.Length <= 0 Then
@@ -832,7 +832,7 @@ Public Class CProjectHandler
         If StrComp(Right(sDestination, 1), "\") <> 0 Then sDestination += "\"
         ' vbTextCompare ignores case, so copying a file onto itself under a differently cased path
         ' is refused as well.
-        If StrComp(fi.FullName, sDestination + fi.Name, vbTextCompare) = 0 Then
+        If StrComp(fi.FullName, Path.GetFullPath(sDestination + fi.Name), vbTextCompare) = 0 Then
             MsgBox(GetRsc("ERR_FILE_COPY_IDENTICAL_TARGET"), _
                       MsgBoxStyle.Exclamation, GetRsc("APP_TITLE_SHORT"))
             Return False
@@ -995,11 +995,11 @@ Public Class CProjectHandler
             Return False
         End Try
 
-        ' Open documents under the moved folder get the new prefix. Example: FilePath
-        ' "C:\p\old\sub\" with sourceDir "C:\p\old" and destDir "C:\p\new" becomes
-        ' "C:\p\new\sub\". This runs only after the move succeeded.
+        ' Open documents under the moved folder (its path plus a separator) get the new prefix.
+        ' Example: FilePath "C:\p\old\sub\" with sourceDir "C:\p\old" and destDir "C:\p\new"
+        ' becomes "C:\p\new\sub\"; "C:\p\old2\" stays. This runs only after the move succeeded.
         For Each d As frmDoc In Docs
-            If Not d Is Nothing AndAlso d.FilePath.StartsWith(sourceDir) Then
+            If Not d Is Nothing AndAlso d.FilePath.StartsWith(sourceDir & Path.DirectorySeparatorChar) Then
                 d.FilePath = d.FilePath.Remove(0, sourceDir.Length)
                 d.FilePath = d.FilePath.Insert(0, destDir)
             End If

@@ -10,6 +10,8 @@ Module modGlb
         ' A value repeated in sReplacement keeps only its first position, and later copies become
         ' empty. For example, FormatMsg("%1 and %2", "x", "x") gives "x and ". An array passed
         ' explicitly is changed in place.
+        ' A literal backslash-n in the message text (not in the values put in) becomes a line break.
+        sMsg = sMsg.Replace("\n", Environment.NewLine)
         If Not sReplacement Is Nothing Then
             Dim i, j, icnt As Integer
             For i = 0 To sReplacement.GetUpperBound(0) 'prohledani obsahu
@@ -25,8 +27,6 @@ Module modGlb
                 sMsg = sMsg.Replace("%" & CStr(i + CInt(1)), sReplacement(i))
             Next
         End If
-        ' A literal backslash-n in the message becomes a line break.
-        sMsg = sMsg.Replace("\n", Environment.NewLine)
         Return sMsg
     End Function
 

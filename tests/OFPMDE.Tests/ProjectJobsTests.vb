@@ -139,4 +139,39 @@ Public Class ProjectJobsTests
         Ide.M(Ide.G("ProjectHandler"), "m_TVW_DragDrop", tvw, New DragEventArgs(New DataObject(dragged), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy))
         Assert.True(File.Exists(Path.Combine(dir, "sub", "notes.xyz")))
     End Sub
+
+    <Fact>
+    Public Sub ProjectTree_PasteAsksWithTheWholePath_AndRefusesAFilesOwnFolder()
+        OpenMission()
+        Command("notes.xyz", "mnucProjsCopy")
+        Command("sub", "mnucProjsPaste")
+        Ide.AnswerMsgBox(DialogResult.No)
+        Command("sub", "mnucProjsPaste")
+        Assert.Equal("The file " & Path.Combine(dir, "sub") & "\notes.xyz already exists." & Environment.NewLine & "Do you want to replace it?", Ide.Said)
+        tvw.SelectedNode = tvw.Nodes(0)
+        Ide.AnswerMsgBox(DialogResult.No)
+        Ide.Click(frame, "mnucProjsPaste")
+        Assert.Equal("A file cannot be copied onto itself.", Ide.Said)
+    End Sub
+
+    <Fact>
+    Public Sub ProjectTree_NewFolderTakesTheTypedName()
+        tvw.SelectedNode = OpenMission()
+        Ide.Click(frame, "mnucProjsNewFolder")
+        Ide.M(tvw, "edit_text_box").Text = "maps"
+        tvw.Nodes(0).Nodes(0).EndEdit(False)
+        Assert.Equal({"maps", "sub"}, Directory.GetDirectories(dir).Select(Function(d) Path.GetFileName(d)).OrderBy(Function(d) d))
+    End Sub
+
+    <Fact>
+    Public Sub ProjectTree_RenamingAFolderMovesOnlyTheOpenDocumentsUnderIt()
+        Directory.CreateDirectory(Path.Combine(dir, "sub2"))
+        File.WriteAllText(Path.Combine(dir, "sub2", "c.sqs"), "~1" & vbCrLf)
+        OpenMission()
+        Ide.Run("modFileHandler", "FileOpen", Path.Combine(dir, "sub2", "c.sqs"), True)
+        Ide.Run("modFileHandler", "FileOpen", Path.Combine(dir, "sub", "b.sqf"), True)
+        Rename("sub", "t")
+        Assert.Equal(Path.Combine(dir, "sub2") & Path.DirectorySeparatorChar, Ide.G("Docs")(0).FilePath)
+        Assert.Equal(Path.Combine(dir, "t") & Path.DirectorySeparatorChar, Ide.G("Docs")(1).FilePath)
+    End Sub
 End Class
