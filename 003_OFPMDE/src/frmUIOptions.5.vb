@@ -517,9 +517,9 @@ Partial Public Class frmUIOptions
 #End Region
 
 #Region "Others"
-    Private Sub udRecentFiles_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles udRecentFiles.Validating
+    Private Sub udRecentFiles_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles udRecentFiles.ValueChanged
         ' Clamps to 0..8 before Convert.ToByte, which rounds the decimal value. For example,
-        ' 12 is stored as 8. Validating runs only when the control loses focus.
+        ' 12 is stored as 8.
         If DirectCast(sender, NumericUpDown).Value > 8 Then
             DirectCast(sender, NumericUpDown).Value = 8
         ElseIf DirectCast(sender, NumericUpDown).Value < 0 Then

@@ -149,8 +149,9 @@ Public Class OptionsTests
             UI.AddRecentFile(Path.Combine(dir, f))
         Next
         Dim dlg As OFPMDE.frmUIOptions = Options(1, 1)
-        M(dlg, "udRecentFiles").Value = 3
-        Raise(dlg, "udRecentFiles_Validating", New System.ComponentModel.CancelEventArgs(), M(dlg, "udRecentFiles"))
+        ' Set with the spin arrows, the box never having had the focus.
+        M(dlg, "udRecentFiles").Value = 4
+        M(dlg, "udRecentFiles").DownButton()
         M(dlg, "chkDLGPaths").Checked = False
         M(dlg, "rbInfoHeadersCZ").Checked = True
         M(dlg, "chkSplash").Checked = False
