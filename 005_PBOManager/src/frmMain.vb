@@ -375,8 +375,8 @@ Public Class frmMain
             nFileNode.Checked = bCompressFlag
 
             ' Stored relative to the mission folder, e.g. "C:\M\Foo\sub\a.sqs" with path
-            ' "C:\M\Foo" gives "sub\a.sqs".
-            m_PkI.Files(m_PkI.Files.GetUpperBound(0)).PackedFullName = fiFile.FullName.Replace(m_PkI.ExtractionPath & Path.DirectorySeparatorChar, String.Empty)
+            ' "C:\M\Foo" gives "sub\a.sqs", with "\" on every platform as packages hold it.
+            m_PkI.Files(m_PkI.Files.GetUpperBound(0)).PackedFullName = fiFile.FullName.Replace(m_PkI.ExtractionPath & Path.DirectorySeparatorChar, String.Empty).Replace(Path.DirectorySeparatorChar, "\"c)
             m_PkI.Files(m_PkI.Files.GetUpperBound(0)).Name = fiFile.Name
             m_PkI.Files(m_PkI.Files.GetUpperBound(0)).Compressed = bCompressFlag
             m_PkI.Files(m_PkI.Files.GetUpperBound(0)).FileTimeStamp = modGlb.DateTimeToUnixTimeStamp(fiFile.LastWriteTime, True)

@@ -92,7 +92,7 @@ Public Class FrmMainTests
     End Sub
 
     <Fact>
-    Public Sub SelDir_TicksCompressibleFiles_PacksIntoParentPbo()
+    Public Sub SelDir_TicksCompressibleFiles_PacksIntoParentPboUnderBackslashNames()
         Dim dir As String = Path.Combine(m_Dir, "Miss")
         Directory.CreateDirectory(Path.Combine(dir, "sub"))
         File.WriteAllText(Path.Combine(dir, "init.sqs"), "hint ""hello hello hello""")
@@ -108,7 +108,7 @@ Public Class FrmMainTests
         Assert.True(New Extractor(Path.Combine(m_Dir, "Miss.pbo")).GetPackageInfo(pk))
         Assert.Equal({True, False, True}, pk.Files.Select(Function(f) f.Compressed).ToArray)
         Run("SelPBO", pk.PackageFullName)
-        Assert.Equal({"init.sqs", "pic.jpg", Path.Combine("sub", "mission.sqm")}, Entries)
+        Assert.Equal({"init.sqs", "pic.jpg", "sub\mission.sqm"}, Entries)
     End Sub
 
     <Fact>
