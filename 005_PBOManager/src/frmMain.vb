@@ -654,9 +654,9 @@ Public Class frmMain
                         End If
                     End If
 
-                    m_PkI.Files(CInt(e.Node.Tag)).Compressed = e.Node.Checked
-
                 End If
+
+                m_PkI.Files(CInt(e.Node.Tag)).Compressed = e.Node.Checked
             End If
 
         End If

@@ -111,6 +111,44 @@ Public Class FrmMainTests
         Assert.Equal({"init.sqs", "pic.jpg", "sub\mission.sqm"}, Entries)
     End Sub
 
+    ''' <summary>m_Dir/Miss holding init.sqs, pic.jpg, s1/a.sqs and s2/b.sqs.</summary>
+    Private Function MakeMission() As String
+        Dim dir As String = Path.Combine(m_Dir, "Miss")
+        For Each f As String In {"init.sqs", "pic.jpg", Path.Combine("s1", "a.sqs"), Path.Combine("s2", "b.sqs")}
+            Directory.CreateDirectory(Path.GetDirectoryName(Path.Combine(dir, f)))
+            File.WriteAllText(Path.Combine(dir, f), f)
+        Next
+        Return dir
+    End Function
+
+    ''' <summary>Each file node's name and check mark, by name.</summary>
+    Private Function Marks() As String
+        Dim files As IEnumerable(Of TreeNode) = Root.Nodes.Cast(Of TreeNode).SelectMany(Function(n) If(n.Tag Is Nothing, n.Nodes.Cast(Of TreeNode), {n}))
+        Return String.Join(" ", files.Select(Function(n) n.Text & "=" & n.Checked).OrderBy(Function(s) s))
+    End Function
+
+    ''' <summary>Clicks Pack; each packed file's name and whether Miss.pbo holds it compressed, by name.</summary>
+    Private Function Pack() As String
+        Click("btnAction")
+        Dim pk As New PACKAGE_INFO
+        Assert.True(New Extractor(Path.Combine(m_Dir, "Miss.pbo")).GetPackageInfo(pk))
+        Return String.Join(" ", pk.Files.Select(Function(f) f.Name & "=" & f.Compressed).OrderBy(Function(s) s))
+    End Function
+
+    <Fact>
+    Public Sub UncheckFolderThenCheckAllAnsweringNo_PacksWhatTheMarksShow()
+        Run("SelDir", MakeMission())
+        Node("[s1]").Checked = False
+        Assert.Equal("a.sqs=False b.sqs=True init.sqs=True pic.jpg=False", Pack())
+        ' The .jpg's question is answered No.
+        Dim answer As New Timer With {.Interval = 200}
+        AddHandler answer.Tick, Sub() Application.OpenForms.Cast(Of Form).Last(Function(f) f.Modal).DialogResult = DialogResult.No
+        answer.Start()
+        Click("mnucCheckAll")
+        answer.Dispose()
+        Assert.Equal(Marks, Pack())
+    End Sub
+
     <Fact>
     Public Sub Interrupt_StopsExtractionAfterTheCurrentFile()
         Dim pbo As String = MakePbo()
