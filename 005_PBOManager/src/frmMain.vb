@@ -216,10 +216,11 @@ Public Class frmMain
 
     Private Sub PackDir()
 
-        ' Files are sorted before the Compressor is built from m_PkI.
-        m_PkI.SortFiles()
+        ' The Compressor gets a sorted copy, so the tree nodes' Tags still index m_PkI.Files.
+        Dim oPkI As modGlb.PACKAGE_INFO = m_PkI
+        oPkI.SortFiles()
 
-        m_Compressor = New Compressor(m_PkI)
+        m_Compressor = New Compressor(oPkI)
 
         EnableUI(False)
         lblLastAction.Text = ""

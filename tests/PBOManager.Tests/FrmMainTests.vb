@@ -150,6 +150,16 @@ Public Class FrmMainTests
     End Sub
 
     <Fact>
+    Public Sub MarksAfterAPack_ChangeTheirOwnFile()
+        Run("SelDir", MakeMission())
+        Pack()
+        Node("init.sqs").Checked = False
+        Assert.Equal("a.sqs=True b.sqs=True init.sqs=False pic.jpg=False", Pack())
+        Node("init.sqs").Checked = True
+        Assert.Equal(Marks, Pack())
+    End Sub
+
+    <Fact>
     Public Sub Interrupt_StopsExtractionAfterTheCurrentFile()
         Dim pbo As String = MakePbo()
         Run("SelPBO", pbo)
