@@ -192,8 +192,9 @@ Module modGlb
         MDIFrame.Cursor = Cursors.WaitCursor
         Application.DoEvents()
         ' Process caches MainWindowHandle, so Refresh is needed on each 500 ms poll. The UI thread
-        ' is blocked until the window appears.
-        While PBOManager.MainWindowHandle.Equals(IntPtr.Zero)
+        ' is blocked until the window appears; Mono never gives another process's window, so there
+        ' it does not wait and IntPtr.Zero is returned.
+        While PBOManager.MainWindowHandle.Equals(IntPtr.Zero) AndAlso Type.GetType("Mono.Runtime") Is Nothing
             Thread.Sleep(500)
             PBOManager.Refresh()
         End While

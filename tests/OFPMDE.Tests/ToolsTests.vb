@@ -79,8 +79,8 @@ Public Class ToolsTests
         tvw.SelectedNode = tvw.Nodes.Add(sDir)
         tvw.SelectedNode.Tag = sDir
 
-        ' OpenPBOManager then waits for the manager's window handle, which Mono never gives, so
-        ' the click runs on its own thread, ended after the check.
+        ' The click runs on its own thread, ended after the check, so that a wait for the
+        ' manager's window handle (which Mono never gives) cannot hold the test up.
         Dim t As New Thread(Sub()
                                 Try
                                     Click(frame, "mnucProjsPack_Click")
@@ -92,5 +92,25 @@ Public Class ToolsTests
         Dim args() As String = EndChild("PBOManager.exe")
         t.Abort()
         Assert.Equal(New String() {Path.Combine(AppDir, "PBOManager.exe"), sDir}, args.Skip(1))
+    End Sub
+
+    <Fact>
+    Public Sub ToolsMenuPBOManager_StartsTheManagerAndLeavesTheFrameUsable()
+        Dim frame As Form = Ide.Start()
+        StartUpTests.Field("PBO_MANAGER_EXE").SetValue(Nothing, Path.Combine(AppDir, "PBOManager.exe"))
+        StartUpTests.Field("PBOManager").SetValue(Nothing, Nothing)
+        Try
+            ' Should the click wait for a window handle, the manager is taken from it after 10 s
+            ' (the wait then ends in an error), so the test fails rather than hangs.
+            Using watchdog As New Threading.Timer(Sub(o) StartUpTests.Field("PBOManager").SetValue(Nothing, Nothing), Nothing, 10000, Timeout.Infinite)
+                Ide.Click(frame, "mnuToolsPBO")
+            End Using
+            Assert.Equal(New String() {Path.Combine(AppDir, "PBOManager.exe")}, EndChild("PBOManager.exe").Skip(1))
+            Assert.Equal(Cursors.Default, frame.Cursor)
+            Ide.Click(frame, "mnuFileNewFileSQS")
+            Assert.StartsWith("; SQS script", Ide.Doc().RTB.Text)
+        Finally
+            Ide.Stop()
+        End Try
     End Sub
 End Class
