@@ -216,10 +216,11 @@ Public Class frmMain
 
     Private Sub PackDir()
 
-        ' Files are sorted before the Compressor is built from m_PkI.
-        m_PkI.SortFiles()
+        ' The Compressor gets a sorted copy, so the tree nodes' Tags still index m_PkI.Files.
+        Dim oPkI As modGlb.PACKAGE_INFO = m_PkI
+        oPkI.SortFiles()
 
-        m_Compressor = New Compressor(m_PkI)
+        m_Compressor = New Compressor(oPkI)
 
         EnableUI(False)
         lblLastAction.Text = ""
@@ -375,8 +376,8 @@ Public Class frmMain
             nFileNode.Checked = bCompressFlag
 
             ' Stored relative to the mission folder, e.g. "C:\M\Foo\sub\a.sqs" with path
-            ' "C:\M\Foo" gives "sub\a.sqs".
-            m_PkI.Files(m_PkI.Files.GetUpperBound(0)).PackedFullName = fiFile.FullName.Replace(m_PkI.ExtractionPath & Path.DirectorySeparatorChar, String.Empty)
+            ' "C:\M\Foo" gives "sub\a.sqs", with "\" on every platform as packages hold it.
+            m_PkI.Files(m_PkI.Files.GetUpperBound(0)).PackedFullName = fiFile.FullName.Replace(m_PkI.ExtractionPath & Path.DirectorySeparatorChar, String.Empty).Replace(Path.DirectorySeparatorChar, "\"c)
             m_PkI.Files(m_PkI.Files.GetUpperBound(0)).Name = fiFile.Name
             m_PkI.Files(m_PkI.Files.GetUpperBound(0)).Compressed = bCompressFlag
             m_PkI.Files(m_PkI.Files.GetUpperBound(0)).FileTimeStamp = modGlb.DateTimeToUnixTimeStamp(fiFile.LastWriteTime, True)
@@ -654,9 +655,9 @@ Public Class frmMain
                         End If
                     End If
 
-                    m_PkI.Files(CInt(e.Node.Tag)).Compressed = e.Node.Checked
-
                 End If
+
+                m_PkI.Files(CInt(e.Node.Tag)).Compressed = e.Node.Checked
             End If
 
         End If
