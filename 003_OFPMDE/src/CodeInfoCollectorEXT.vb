@@ -288,6 +288,8 @@ Friend Class CodeInfoCollectorEXT
                                 Exit For
                             End If
                         Next
+                        ' Nothing but whitespace or comments after the header: the body is not typed yet.
+                        If I2 > m_iUBound Then Exit Sub
 
                         ' If the byte is not '{', an error is reported from i + 1 to that byte,
                         ' and GetClass still starts scanning from there.
@@ -493,6 +495,7 @@ Friend Class CodeInfoCollectorEXT
                                 Exit For
                             End If
                         Next
+                        If iX > m_iUBound Then Exit For
 
                         If m_BufText(iX) <> 123 Then  '#{
 

@@ -191,6 +191,23 @@ Public Class EditorToolsTests
     End Sub
 
     <Fact>
+    Public Sub ExtCodeInfo_LastClassWithoutABodyYet()
+        ' The collector as the code info timer makes it: a fault in it ends OFPMDE, and would leave
+        ' the timer's wait here running.
+        Dim box As SHEditBox.RTB = Open("n.ext", "")
+        Dim make As ConstructorInfo = StartUp.Assembly.GetType("OFPMDE.CodeInfoCollectorEXT").GetConstructors(All)(0)
+        Dim args() As Object = {box, Nothing}
+        box.Text = "class A {};" & vbLf & "class Bad : Base" & vbLf
+        box.GetCharBytes()
+        make.Invoke(args)
+        Assert.Equal("A|Bad : Base", Texts(args(1)))
+        box.Text = "class A {" & vbLf & " class In : Base"
+        box.GetCharBytes()
+        make.Invoke(args)
+        Assert.Equal("In : Base", Texts(args(1)(0).Nodes))
+    End Sub
+
+    <Fact>
     Public Sub QuickKeywordMenu_InsertsTheKeywordOutsideQuotes()
         Dim box As SHEditBox.RTB = Open("q.sqs", "player setD" & vbCrLf & "hint ""setD" & vbCrLf)
         Dim qkm As ListBox = M(Doc, "lbQKM"), rg As New SHEditBox.CHARRANGE With {.cpMin = 7, .cpMax = 10}
