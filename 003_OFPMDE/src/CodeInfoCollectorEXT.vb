@@ -234,12 +234,16 @@ Friend Class CodeInfoCollectorEXT
                             If I2 >= m_iUBound Then Exit Sub
 
                             '#{, #: or #\
-                            If m_BufText(I2) <> AscW("{") And _
+                            If m_BufText(I2) = AscW(";") Then
+                                ' A ';' after the name ends a declaration without a body.
+                                ParentCU.ImageIndex = 16 : ParentCU.SelectedImageIndex = 16
+                                m_CodeInfoCol.Add(ParentCU)
+                                lngP = I2 : Continue For
+                            ElseIf m_BufText(I2) <> AscW("{") And _
                                 m_BufText(I2) <> AscW(":") And _
                                  m_BufText(I2) <> AscW("\") Then
 
-                                ' Only '{', ':' or '\' may follow a class name. Anything else is
-                                ' marked as a one-byte error range.
+                                ' Anything else is marked as a one-byte error range.
                                 li = New ListViewItem
                                 li.Tag = I2
                                 li.SubItems(0).Text = GetRsc("ERR_CLASS_BAD_BODY_START")
@@ -452,7 +456,12 @@ Friend Class CodeInfoCollectorEXT
                             If iX >= m_iUBound Then Exit For
 
                             '#{, #: or #\
-                            If m_BufText(iX) <> AscW("{") And _
+                            If m_BufText(iX) = AscW(";") Then
+                                ' A ';' after the name ends a declaration without a body.
+                                ChildCU.ImageIndex = 16 : ChildCU.SelectedImageIndex = 16
+                                ParentNode.Nodes.Add(ChildCU)
+                                lngP = iX : Continue For
+                            ElseIf m_BufText(iX) <> AscW("{") And _
                                 m_BufText(iX) <> AscW(":") And _
                                  m_BufText(iX) <> AscW("\") Then
 

@@ -208,6 +208,15 @@ Public Class EditorToolsTests
     End Sub
 
     <Fact>
+    Public Sub ExtCodeInfo_ClassDeclaredWithoutABody()
+        Open("d.ext", "class Top;" & vbCrLf & "class CfgVehicles {" & vbCrLf & " class All;" & vbCrLf & " class Car : All {};" & vbCrLf & "};" & vbCrLf)
+        Dim tvw As TreeView = M(Frame, "tvwStruct")
+        Assert.Equal("Top|CfgVehicles", Texts(tvw.Nodes))
+        Assert.Equal("All|Car : All", Texts(tvw.Nodes(1).Nodes))
+        Assert.Empty(CType(M(Frame, "lvwErrors"), ListView).Items)
+    End Sub
+
+    <Fact>
     Public Sub QuickKeywordMenu_InsertsTheKeywordOutsideQuotes()
         Dim box As SHEditBox.RTB = Open("q.sqs", "player setD" & vbCrLf & "hint ""setD" & vbCrLf)
         Dim qkm As ListBox = M(Doc, "lbQKM"), rg As New SHEditBox.CHARRANGE With {.cpMin = 7, .cpMax = 10}
