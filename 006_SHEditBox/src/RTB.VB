@@ -537,7 +537,9 @@ Public NotInheritable Class RTB
 
     Public Shadows Sub Redo()
         m_iTextLen = -1
+        m_bDoNotEvents = True
         MyBase.Redo()
+        m_bDoNotEvents = False
 
         Invalidate()
         Application.DoEvents()

@@ -146,6 +146,16 @@ Public Class FileJobsTests
     End Sub
 
     <Fact>
+    Public Sub EditRedo_RedoesTypingUndoneInAScript()
+        Ide.Run("modFileHandler", "FileOpen", Script("u.sqf", "_x = 1;"), True)
+        Ide.Doc().RTB.SelectionStart = 7
+        Ide.Type("q", "q", "q")
+        Ide.Click(frame, "mnuEditUndo")
+        Ide.Click(frame, "mnuEditRedo")
+        Assert.Equal("_x = 1;qqq", Ide.Doc().RTB.Text)
+    End Sub
+
+    <Fact>
     Public Sub ViewMenu_HidesAndShowsTheRightAndBottomPanes()
         Ide.Run("modFileHandler", "FileOpen", Script("v.sqs", "~1" & vbCrLf), True)
         Dim right As Control = Ide.M(frame, "pnlRight"), bottom As Control = Ide.M(frame, "pnlBottom")

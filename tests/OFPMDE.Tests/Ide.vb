@@ -52,6 +52,21 @@ Friend Module Ide
     End Function
 
     ''' <summary>
+    ''' Keys typed one by one into the current document through Mono's keyboard path, as SendKeys
+    ''' types into the active window (there is none without a window manager).
+    ''' </summary>
+    Friend Sub Type(ByVal ParamArray keys() As String)
+        Const f As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Static
+        Dim box As Control = Doc().RTB
+        box.Focus()
+        For Each k As String In keys
+            GetType(SendKeys).GetMethod("Parse", f).Invoke(Nothing, {k})
+            GetType(Control).Assembly.GetType("System.Windows.Forms.XplatUI").GetMethod("SendInput", f).Invoke(Nothing, {box.Handle, GetType(SendKeys).GetField("keys", f).GetValue(Nothing)})
+            Application.DoEvents()
+        Next
+    End Sub
+
+    ''' <summary>
     ''' InitializeGlobals on the files shipped beside the tests (modStartUp's paths, settings at their
     ''' defaults), then the main frame shown.
     ''' </summary>
