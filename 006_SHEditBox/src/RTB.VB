@@ -1353,10 +1353,10 @@ exit_sub:
                         Dim i As Integer
                         For i = iLineStart To m_iTextLen - 1
                             If m_CharBytes(i) <> 9 Then
+                                m_InsertTabs = i - iLineStart
                                 MyBase.OnKeyDown(e)
                                 Application.DoEvents()
 
-                                m_InsertTabs = i - iLineStart
                                 Exit Sub
                             End If
                         Next

@@ -167,6 +167,25 @@ Public Class RTBTests
         Assert.Equal("hint ""x""", m_Rtb.Text)
     End Sub
 
+    ''' <summary>Keys typed one by one through Mono's keyboard path, as SendKeys types into the active window (none without a window manager).</summary>
+    Private Sub Type(ByVal ParamArray keys() As String)
+        Const f As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static
+        m_Rtb.Focus()
+        For Each k As String In keys
+            GetType(SendKeys).GetMethod("Parse", f).Invoke(Nothing, {k})
+            GetType(Control).Assembly.GetType("System.Windows.Forms.XplatUI").GetMethod("SendInput", f).Invoke(Nothing, {m_Rtb.Handle, GetType(SendKeys).GetField("keys", f).GetValue(Nothing)})
+            Application.DoEvents()
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub EnterIndentsTheNewLineBeforeTheTypedText()
+        Load(DOC_TYPES.SQF, vbTab & vbTab & "_a = 1;")
+        m_Rtb.SelectionStart = 9
+        Type("{ENTER}", "b")
+        Assert.Equal(vbTab & vbTab & "_a = 1;" & vbLf & vbTab & vbTab & "b", m_Rtb.Text)
+    End Sub
+
     <Fact>
     Public Sub PositionsKnowTheirWordCommentQuotesAndLabel()
         Load(DOC_TYPES.SQS, "; note" & vbCrLf & "#top" & vbCrLf & "hint ""a b""")
