@@ -489,12 +489,8 @@ Public Class frmDoc
                 e.Handled = True
 
             Case Keys.Enter
-                ' Enter is left unhandled so the RTB still inserts the line break after the
-                ' keyword.
                 QKMInsertKeyword()
-                'do not set handled=true, 
-                'or return will be disabled 
-                'in the rich text box
+                e.SuppressKeyPress = True
 
             Case Keys.Escape
                 QKMHide()

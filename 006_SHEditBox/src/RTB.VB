@@ -1347,7 +1347,7 @@ exit_sub:
                     SendMessage(Handle(), EM_STOPGROUPTYPING, 0, 0)
 
 
-                    If e.KeyCode = Keys.Enter Then
+                    If e.KeyCode = Keys.Enter AndAlso Not m_QKMInView Then
                         m_InsertTabs = 0
                         Dim iLineStart As Integer = GetFirstCharIndexOfLine()
                         Dim i As Integer
@@ -1395,6 +1395,8 @@ exit_sub:
 
     Protected Overrides Sub OnKeyPress(ByVal e As System.Windows.Forms.KeyPressEventArgs)
         Dim Msg As Integer = Asc(e.KeyChar)
+        ' Enter picks from the keyword menu: its character makes no new line.
+        If Msg = 13 AndAlso m_QKMInView Then e.Handled = True
 
         If Msg >= 40 AndAlso Msg <= 47 OrElse _
             Msg >= 58 AndAlso Msg <= 62 OrElse _

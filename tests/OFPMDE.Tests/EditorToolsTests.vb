@@ -217,6 +217,14 @@ Public Class EditorToolsTests
     End Sub
 
     <Fact>
+    Public Sub QuickKeywordMenu_EnterReplacesOnlyTheTypedLetters()
+        Dim box As SHEditBox.RTB = Open("k.sqf", vbTab & vbCrLf & "zint alpha" & vbCrLf)
+        box.SelectionStart = 1
+        Ide.Type("s", "k", "{ENTER}", " ")
+        Assert.Equal(vbTab & "SkipTime " & vbLf & "zint alpha" & vbLf, box.Text)
+    End Sub
+
+    <Fact>
     Public Sub QuickKeywordMenu_InsertsTheKeywordOutsideQuotes()
         Dim box As SHEditBox.RTB = Open("q.sqs", "player setD" & vbCrLf & "hint ""setD" & vbCrLf)
         Dim qkm As ListBox = M(Doc, "lbQKM"), rg As New SHEditBox.CHARRANGE With {.cpMin = 7, .cpMax = 10}
