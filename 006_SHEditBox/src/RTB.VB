@@ -431,8 +431,8 @@ Public NotInheritable Class RTB
     Public Sub Paste()
         If Me.CanPaste(DataFormats.GetFormat(DataFormats.Text)) Then
             Dim clipText As String
-            clipText = CType(Clipboard.GetDataObject.GetData(DataFormats.Text), String)
-            If clipText.Length = 0 Then Exit Sub
+            clipText = CType(If(Clipboard.GetDataObject, New DataObject).GetData(DataFormats.Text), String)
+            If Len(clipText) = 0 Then Exit Sub
 
             Dim lIndex, lLine, BlockLen As Integer
             Dim bytes() As Byte

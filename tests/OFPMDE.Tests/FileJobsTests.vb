@@ -156,6 +156,14 @@ Public Class FileJobsTests
     End Sub
 
     <Fact>
+    Public Sub EditPaste_WithAnEmptyClipboardDoesNothing()
+        Ide.Run("modFileHandler", "FileOpen", Script("e.sqf", "_x = 1;"), True)
+        Ide.Click(frame, "mnuEdiClearClpbrd")
+        Ide.Click(frame, "mnuEditPaste")
+        Assert.Equal("_x = 1;", Ide.Doc().RTB.Text)
+    End Sub
+
+    <Fact>
     Public Sub ViewMenu_HidesAndShowsTheRightAndBottomPanes()
         Ide.Run("modFileHandler", "FileOpen", Script("v.sqs", "~1" & vbCrLf), True)
         Dim right As Control = Ide.M(frame, "pnlRight"), bottom As Control = Ide.M(frame, "pnlBottom")
