@@ -54,9 +54,9 @@ Public Class Windows
         Return handle
     End Function
 
-    ''' <summary>The box's text as ANSI bytes, paragraphs ending in CR, or CR LF.</summary>
+    ''' <summary>The box's text as ANSI bytes, paragraphs ending in CR, or CR LF (one, where a line was given CR LF).</summary>
     Private Shared Function AnsiText(ByVal box As TextBoxBase, ByVal bCrLf As Boolean) As Byte()
-        Return Enc.GetBytes(box.Text.Replace(vbLf, If(bCrLf, vbCrLf, vbCr)))
+        Return Enc.GetBytes(box.Text.Replace(vbLf, If(bCrLf, vbCrLf, vbCr)).Replace(vbCr & vbCrLf, vbCrLf))
     End Function
 
     Private Shared Function FromAnsi(ByVal p As IntPtr) As String

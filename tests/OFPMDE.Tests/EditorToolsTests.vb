@@ -250,6 +250,8 @@ Public Class EditorToolsTests
         Assert.Equal("#define CT_BUTTON 1", CType(G("TTT"), ToolTip).GetToolTip(tvw))
         M(Frame, "tvwTemplates_DoubleClick", Nothing, EventArgs.Empty)
         Assert.Equal({"#define CT_BUTTON" & vbTab & "1", ""}, box.Lines)
+        M(Frame, "mnuFileSave").PerformClick()
+        Assert.Equal("#define CT_BUTTON" & vbTab & "1" & vbCrLf, File.ReadAllText(Path.Combine(Dir, "t.ext")))
     End Sub
 
     <Fact>
