@@ -427,8 +427,8 @@ Public NotInheritable Class RTB
     Public Sub Paste()
         If Me.CanPaste(DataFormats.GetFormat(DataFormats.Text)) Then
             Dim clipText As String
-            clipText = CType(Clipboard.GetDataObject.GetData(DataFormats.Text), String)
-            If clipText.Length = 0 Then Exit Sub
+            clipText = CType(If(Clipboard.GetDataObject, New DataObject).GetData(DataFormats.Text), String)
+            If Len(clipText) = 0 Then Exit Sub
 
             Dim lIndex, lLine, BlockLen As Integer
             Dim bytes() As Byte
@@ -533,7 +533,9 @@ Public NotInheritable Class RTB
 
     Public Shadows Sub Redo()
         m_iTextLen = -1
+        m_bDoNotEvents = True
         MyBase.Redo()
+        m_bDoNotEvents = False
 
         Invalidate()
         Application.DoEvents()
@@ -1337,16 +1339,16 @@ exit_sub:
                     SendMessage(Handle(), EM_STOPGROUPTYPING, 0, 0)
 
 
-                    If e.KeyCode = Keys.Enter Then
+                    If e.KeyCode = Keys.Enter AndAlso Not m_QKMInView Then
                         m_InsertTabs = 0
                         Dim iLineStart As Integer = GetFirstCharIndexOfLine()
                         Dim i As Integer
                         For i = iLineStart To m_iTextLen - 1
                             If m_CharBytes(i) <> 9 Then
+                                m_InsertTabs = i - iLineStart
                                 MyBase.OnKeyDown(e)
                                 Application.DoEvents()
 
-                                m_InsertTabs = i - iLineStart
                                 Exit Sub
                             End If
                         Next
@@ -1385,6 +1387,8 @@ exit_sub:
 
     Protected Overrides Sub OnKeyPress(ByVal e As System.Windows.Forms.KeyPressEventArgs)
         Dim Msg As Integer = Asc(e.KeyChar)
+        ' Enter picks from the keyword menu: its character makes no new line.
+        If Msg = 13 AndAlso m_QKMInView Then e.Handled = True
 
         If Msg >= 40 AndAlso Msg <= 47 OrElse _
             Msg >= 58 AndAlso Msg <= 62 OrElse _

@@ -245,6 +245,40 @@ Public Class EditorToolsTests
     End Sub
 
     <Fact>
+    Public Sub ExtCodeInfo_LastClassWithoutABodyYet()
+        ' The collector as the code info timer makes it: a fault in it ends OFPMDE, and would leave
+        ' the timer's wait here running.
+        Dim box As SHEditBox.RTB = Open("n.ext", "")
+        Dim make As ConstructorInfo = StartUp.Assembly.GetType("OFPMDE.CodeInfoCollectorEXT").GetConstructors(All)(0)
+        Dim args() As Object = {box, Nothing}
+        box.Text = "class A {};" & vbLf & "class Bad : Base" & vbLf
+        box.GetCharBytes()
+        make.Invoke(args)
+        Assert.Equal("A|Bad : Base", Texts(args(1)))
+        box.Text = "class A {" & vbLf & " class In : Base"
+        box.GetCharBytes()
+        make.Invoke(args)
+        Assert.Equal("In : Base", Texts(args(1)(0).Nodes))
+    End Sub
+
+    <Fact>
+    Public Sub ExtCodeInfo_ClassDeclaredWithoutABody()
+        Open("d.ext", "class Top;" & vbCrLf & "class CfgVehicles {" & vbCrLf & " class All;" & vbCrLf & " class Car : All {};" & vbCrLf & "};" & vbCrLf)
+        Dim tvw As TreeView = M(Frame, "tvwStruct")
+        Assert.Equal("Top|CfgVehicles", Texts(tvw.Nodes))
+        Assert.Equal("All|Car : All", Texts(tvw.Nodes(1).Nodes))
+        Assert.Empty(CType(M(Frame, "lvwErrors"), ListView).Items)
+    End Sub
+
+    <Fact>
+    Public Sub QuickKeywordMenu_EnterReplacesOnlyTheTypedLetters()
+        Dim box As SHEditBox.RTB = Open("k.sqf", vbTab & vbCrLf & "zint alpha" & vbCrLf)
+        box.SelectionStart = 1
+        Ide.Type("s", "k", "{ENTER}", " ")
+        Assert.Equal(vbTab & "SkipTime " & vbLf & "zint alpha" & vbLf, box.Text)
+    End Sub
+
+    <Fact>
     Public Sub QuickKeywordMenu_InsertsTheKeywordOutsideQuotes()
         Dim box As SHEditBox.RTB = Open("q.sqs", "player setD" & vbCrLf & "hint ""setD" & vbCrLf)
         Dim qkm As ListBox = M(Doc, "lbQKM"), rg As New SHEditBox.CHARRANGE With {.cpMin = 7, .cpMax = 10}
@@ -270,6 +304,8 @@ Public Class EditorToolsTests
         Assert.Equal("#define CT_BUTTON 1", CType(G("TTT"), ToolTip).GetToolTip(tvw))
         M(Frame, "tvwTemplates_DoubleClick", Nothing, EventArgs.Empty)
         Assert.Equal({"#define CT_BUTTON" & vbTab & "1", ""}, box.Lines)
+        M(Frame, "mnuFileSave").PerformClick()
+        Assert.Equal("#define CT_BUTTON" & vbTab & "1" & vbCrLf, File.ReadAllText(Path.Combine(Dir, "t.ext")))
     End Sub
 
     <Fact>
