@@ -150,6 +150,11 @@ Public Class FileJobsTests
     Public Sub RecentFilesAndProjects_AreListedOpenedAndKeptForTheNextStart()
         Dim p As String = Script("r.sqs", "~1" & vbCrLf)
         Ide.Run("modFileHandler", "FileOpen", p, True)
+        ' Its code info is collected before the close, as it is before a user's next click.
+        Dim t As Date = Now.AddSeconds(10)
+        Do
+            Application.DoEvents()
+        Loop Until Ide.M(Ide.Doc(), "m_CIT") Is Nothing OrElse Now > t
         Ide.Run("modFileHandler", "FileClose", -1, False)
         Ide.G("ProjectHandler").CreateProject(dir)
         Dim file As MenuItem = Ide.M(frame, "mnuFileRecentFiles").MenuItems(0)
