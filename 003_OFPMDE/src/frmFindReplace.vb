@@ -829,23 +829,13 @@ Public Class frmFindReplace
                         If lngBuffer + rblmFindWhat > rblmCount OrElse IsWordSeparator(m_FRI.CharBytes(lngBuffer + rblmFindWhat)) Then
                             If StrComp(m_FRI.FindWhat, New String(Enc.GetChars(rbLargeBuffer)), CompareMethod.Binary) = 0 Then
                                 Return lngBuffer
-                            Else
-                                ' Jump past the rejected candidate. With length 5 at 20 this moves
-                                ' to 24, and the loop step resumes at 25.
-                                lngBuffer += (rblmFindWhat - 1)
                             End If
-                        Else
-                            lngBuffer += (rblmFindWhat - 1)
                         End If
                     ElseIf Not m_FRI.MatchCase AndAlso m_FRI.WholeWord Then
                         If lngBuffer + rblmFindWhat > rblmCount OrElse IsWordSeparator(m_FRI.CharBytes(lngBuffer + rblmFindWhat)) Then
                             If StrComp(m_FRI.FindWhat, New String(Enc.GetChars(rbLargeBuffer)), CompareMethod.Text) = 0 Then
                                 Return lngBuffer
-                            Else
-                                lngBuffer += (rblmFindWhat - 1)
                             End If
-                        Else
-                            lngBuffer += (rblmFindWhat - 1)
                         End If
                     ElseIf m_FRI.MatchCase AndAlso Not m_FRI.WholeWord Then
                         ' Match case without Whole word compares raw bytes and skips decoding to
@@ -862,21 +852,13 @@ Public Class frmFindReplace
                         If IsWordSeparator(m_FRI.CharBytes(lngBuffer - 1)) Then
                             If StrComp(m_FRI.FindWhat, New String(Enc.GetChars(rbLargeBuffer)), CompareMethod.Binary) = 0 Then
                                 Return lngBuffer
-                            Else
-                                lngBuffer += (rblmFindWhat - 1)
                             End If
-                        Else
-                            lngBuffer += (rblmFindWhat - 1)
                         End If
                     ElseIf Not m_FRI.MatchCase AndAlso m_FRI.WholeWord Then
                         If IsWordSeparator(m_FRI.CharBytes(lngBuffer - 1)) Then
                             If StrComp(m_FRI.FindWhat, New String(Enc.GetChars(rbLargeBuffer)), CompareMethod.Text) = 0 Then
                                 Return lngBuffer
-                            Else
-                                lngBuffer += (rblmFindWhat - 1)
                             End If
-                        Else
-                            lngBuffer += (rblmFindWhat - 1)
                         End If
                     ElseIf m_FRI.MatchCase AndAlso Not m_FRI.WholeWord Then
                         If CompareArrays(rbFindWhat, rbLargeBuffer) Then Return lngBuffer
@@ -892,21 +874,13 @@ Public Class frmFindReplace
                         If IsWordSeparator(m_FRI.CharBytes(lngBuffer - 1)) AndAlso (lngBuffer + rblmFindWhat > rblmCount OrElse IsWordSeparator(m_FRI.CharBytes(lngBuffer + rblmFindWhat))) Then
                             If StrComp(m_FRI.FindWhat, New String(Enc.GetChars(rbLargeBuffer)), CompareMethod.Binary) = 0 Then
                                 Return lngBuffer
-                            Else
-                                lngBuffer += (rblmFindWhat - 1)
                             End If
-                        Else
-                            lngBuffer += (rblmFindWhat - 1)
                         End If
                     ElseIf Not m_FRI.MatchCase AndAlso m_FRI.WholeWord Then
                         If IsWordSeparator(m_FRI.CharBytes(lngBuffer - 1)) AndAlso (lngBuffer + rblmFindWhat > rblmCount OrElse IsWordSeparator(m_FRI.CharBytes(lngBuffer + rblmFindWhat))) Then
                             If StrComp(m_FRI.FindWhat, New String(Enc.GetChars(rbLargeBuffer)), CompareMethod.Text) = 0 Then
                                 Return lngBuffer
-                            Else
-                                lngBuffer += (rblmFindWhat - 1)
                             End If
-                        Else
-                            lngBuffer += (rblmFindWhat - 1)
                         End If
                     ElseIf m_FRI.MatchCase AndAlso Not m_FRI.WholeWord Then
                         If CompareArrays(rbFindWhat, rbLargeBuffer) Then
@@ -1017,21 +991,13 @@ Public Class frmFindReplace
                         If lngBuffer < rblmFindWhat OrElse IsWordSeparator(m_FRI.CharBytes(lngBuffer - rblmFindWhat)) Then
                             If StrComp(m_FRI.FindWhat, New String(Enc.GetChars(rbLargeBuffer)), CompareMethod.Binary) = 0 Then
                                 Return lngBuffer
-                            Else
-                                lngBuffer -= (rblmFindWhat - 1)
                             End If
-                        Else
-                            lngBuffer -= (rblmFindWhat - 1)
                         End If
                     ElseIf Not m_FRI.MatchCase AndAlso m_FRI.WholeWord Then
                         If lngBuffer < rblmFindWhat OrElse IsWordSeparator(m_FRI.CharBytes(lngBuffer - rblmFindWhat)) Then
                             If StrComp(m_FRI.FindWhat, New String(Enc.GetChars(rbLargeBuffer)), CompareMethod.Text) = 0 Then
                                 Return lngBuffer
-                            Else
-                                lngBuffer -= (rblmFindWhat - 1)
                             End If
-                        Else
-                            lngBuffer -= (rblmFindWhat - 1)
                         End If
                     ElseIf m_FRI.MatchCase AndAlso Not m_FRI.WholeWord Then
                         If CompareArrays(rbFindWhat, rbLargeBuffer) Then Return lngBuffer
@@ -1047,21 +1013,13 @@ Public Class frmFindReplace
                         If IsWordSeparator(m_FRI.CharBytes(lngBuffer + 1)) AndAlso (lngBuffer < rblmFindWhat OrElse IsWordSeparator(m_FRI.CharBytes(lngBuffer - rblmFindWhat))) Then
                             If StrComp(m_FRI.FindWhat, New String(Enc.GetChars(rbLargeBuffer)), CompareMethod.Binary) = 0 Then
                                 Return lngBuffer
-                            Else
-                                lngBuffer -= (rblmFindWhat - 1)
                             End If
-                        Else
-                            lngBuffer -= (rblmFindWhat - 1)
                         End If
                     ElseIf Not m_FRI.MatchCase AndAlso m_FRI.WholeWord Then
                         If IsWordSeparator(m_FRI.CharBytes(lngBuffer + 1)) AndAlso (lngBuffer < rblmFindWhat OrElse IsWordSeparator(m_FRI.CharBytes(lngBuffer - rblmFindWhat))) Then
                             If StrComp(m_FRI.FindWhat, New String(Enc.GetChars(rbLargeBuffer)), CompareMethod.Text) = 0 Then
                                 Return lngBuffer
-                            Else
-                                lngBuffer -= (rblmFindWhat - 1)
                             End If
-                        Else
-                            lngBuffer -= (rblmFindWhat - 1)
                         End If
                     ElseIf m_FRI.MatchCase AndAlso Not m_FRI.WholeWord Then
                         If CompareArrays(rbFindWhat, rbLargeBuffer) Then

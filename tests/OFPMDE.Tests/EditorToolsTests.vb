@@ -114,6 +114,16 @@ Public Class EditorToolsTests
     End Sub
 
     <Fact>
+    Public Sub WholeWordFind_FindsTheWordJustAfterARejectedCandidate()
+        Dim box As SHEditBox.RTB = Open("j.sqs", "beta alpha ba")
+        Find("alpha", "rbFromStart", True)
+        Assert.Equal(5, box.SelectionStart)
+        box.Select(box.TextLength, 0)
+        Find("alpha", "rbUp", True)
+        Assert.Equal(5, box.SelectionStart)
+    End Sub
+
+    <Fact>
     Public Sub WholeWordFindUp_FindsTheWordThatStartsTheText()
         Dim box As SHEditBox.RTB = Open("u.sqs", "alpha = 1" & vbCrLf)
         box.Select(8, 0)
