@@ -497,7 +497,7 @@ Partial Public Class frmMain
         FileOpen("", True)
     End Sub
     Private Sub mnuFileSave_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuFileSave.Click
-        FileSave(-1)
+        If IsAnyDocOpen() Then FileSave(-1)
     End Sub
     Private Sub mnuFileSaveAs_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuFileSaveAs.Click
         FileSaveAs(-1)

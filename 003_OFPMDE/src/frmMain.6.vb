@@ -38,23 +38,23 @@ Partial Public Class frmMain
 	End Sub
 	
 	Private Sub mnuEditUndo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuEditUndo.Click
-		Docs(giCurDoc).RTB.Undo()
+		If IsAnyDocOpen() Then Docs(giCurDoc).RTB.Undo()
 	End Sub
 	
 	Private Sub mnuEditRedo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuEditRedo.Click
-		Docs(giCurDoc).RTB.Redo()
+		If IsAnyDocOpen() Then Docs(giCurDoc).RTB.Redo()
 	End Sub
 	
 	Private Sub mnuEditCopy_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuEditCopy.Click
-		Docs(giCurDoc).RTB.Copy()
+		If IsAnyDocOpen() Then Docs(giCurDoc).RTB.Copy()
 	End Sub
 	
 	Private Sub mnuEditCut_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuEditCut.Click
-		Docs(giCurDoc).RTB.Cut()
+		If IsAnyDocOpen() Then Docs(giCurDoc).RTB.Cut()
 	End Sub
 	
 	Private Sub mnuEditPaste_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuEditPaste.Click
-		Docs(giCurDoc).RTB.Paste()
+		If IsAnyDocOpen() Then Docs(giCurDoc).RTB.Paste()
 	End Sub
 	
 	Private Sub mnuEdiClearClpbrd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuEdiClearClpbrd.Click
@@ -62,7 +62,7 @@ Partial Public Class frmMain
 	End Sub
 	
 	Private Sub mnuEditSelectAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuEditSelectAll.Click
-		Docs(giCurDoc).RTB.SelectAll()
+		If IsAnyDocOpen() Then Docs(giCurDoc).RTB.SelectAll()
 	End Sub
 	
 	Private Sub mnuEditFindReplace_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuEditFindReplace.Click

@@ -147,14 +147,21 @@ Public Class FileJobsTests
     End Sub
 
     <Fact>
+    Public Sub SaveAndEditShortcuts_DoNothingAfterTheLastDocumentIsClosed()
+        Ide.Run("modFileHandler", "FileOpen", Script("s.sqs", "~1" & vbCrLf), True)
+        Ide.AwaitCodeInfo()
+        Ide.Click(frame, "mnuFileCloseFile")
+        For Each item As String In {"mnuFileSave", "mnuEditUndo", "mnuEditRedo", "mnuEditCopy", "mnuEditCut", "mnuEditPaste", "mnuEditSelectAll"}
+            Ide.Click(frame, item)
+        Next
+        Assert.Equal(0, Tabs().Count)
+    End Sub
+
+    <Fact>
     Public Sub RecentFilesAndProjects_AreListedOpenedAndKeptForTheNextStart()
         Dim p As String = Script("r.sqs", "~1" & vbCrLf)
         Ide.Run("modFileHandler", "FileOpen", p, True)
-        ' Its code info is collected before the close, as it is before a user's next click.
-        Dim t As Date = Now.AddSeconds(10)
-        Do
-            Application.DoEvents()
-        Loop Until Ide.M(Ide.Doc(), "m_CIT") Is Nothing OrElse Now > t
+        Ide.AwaitCodeInfo()
         Ide.Run("modFileHandler", "FileClose", -1, False)
         Ide.G("ProjectHandler").CreateProject(dir)
         Dim file As MenuItem = Ide.M(frame, "mnuFileRecentFiles").MenuItems(0)

@@ -46,6 +46,17 @@ Friend Module Ide
         Application.DoEvents()
     End Sub
 
+    ''' <summary>
+    ''' Lets the current document's code info finish, as it does before a user's next click (a document
+    ''' closed before then leaves the frame waiting for it).
+    ''' </summary>
+    Friend Sub AwaitCodeInfo()
+        Dim t As Date = Now.AddSeconds(10)
+        Do
+            Application.DoEvents()
+        Loop Until M(Doc(), "m_CIT") Is Nothing OrElse Now > t
+    End Sub
+
     ''' <summary>The current document (Docs(giCurDoc)).</summary>
     Friend Function Doc() As Object
         Return G("Docs")(G("giCurDoc"))
