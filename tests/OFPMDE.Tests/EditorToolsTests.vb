@@ -201,6 +201,7 @@ Public Class EditorToolsTests
         M(dlg, "cmbReplace").Text = "player"
         M(dlg, "btnReplace").PerformClick()
         Assert.Equal("player 2; hintC 3", File.ReadAllText(b))
+        Assert.Contains(b & " Replaced: 1", Texts(lvw.Items).Split("|"c))
         Assert.Equal("hint 1" & vbCrLf, File.ReadAllText(Path.Combine(Dir, "a.sqs")))
     End Sub
 
