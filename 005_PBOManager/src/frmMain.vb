@@ -266,23 +266,29 @@ Public Class frmMain
     End Sub
 
     ''' <summary>
-    ''' Children are set before their parent, and each change raises AfterCheck.
+    ''' Children are set before their parent, and each change raises AfterCheck. A folder or the root
+    ''' is left as it is when a node below it keeps the other state (a file answered No), so its
+    ''' AfterCheck does not set that file again. Returns whether every node took the state.
     ''' </summary>
-    Private Sub AllNodesChecked(ByVal bCheckedState As Boolean, Optional ByVal parentNodes As TreeNodeCollection = Nothing)
+    Private Function AllNodesChecked(ByVal bCheckedState As Boolean, Optional ByVal parentNodes As TreeNodeCollection = Nothing) As Boolean
 
         If parentNodes Is Nothing Then
             parentNodes = tvw.Nodes
         End If
 
-        If parentNodes.Count = 0 Then Exit Sub
+        AllNodesChecked = True
+        If parentNodes.Count = 0 Then Exit Function
 
         For Each nNode As TreeNode In parentNodes
-            If nNode.Nodes.Count > 0 Then _
-            AllNodesChecked(bCheckedState, nNode.Nodes)
-            nNode.Checked = bCheckedState
+            If nNode.Nodes.Count > 0 AndAlso Not AllNodesChecked(bCheckedState, nNode.Nodes) Then
+                AllNodesChecked = False
+            Else
+                nNode.Checked = bCheckedState
+                If nNode.Checked <> bCheckedState Then AllNodesChecked = False
+            End If
         Next
 
-    End Sub
+    End Function
 
     ''' <summary>
     ''' Lists the archive contents as children of a checked root, each Tagged with its index in

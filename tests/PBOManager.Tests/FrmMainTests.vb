@@ -136,7 +136,7 @@ Public Class FrmMainTests
     End Function
 
     <Fact>
-    Public Sub UncheckFolderThenCheckAllAnsweringNo_PacksWhatTheMarksShow()
+    Public Sub UncheckFolderThenCheckAllAnsweringNo_KeepsTheFileUncompressedUntilTheRootIsChecked()
         Run("SelDir", MakeMission())
         Node("[s1]").Checked = False
         Assert.Equal("a.sqs=False b.sqs=True init.sqs=True pic.jpg=False", Pack())
@@ -146,7 +146,9 @@ Public Class FrmMainTests
         answer.Start()
         Click("mnucCheckAll")
         answer.Dispose()
-        Assert.Equal(Marks, Pack())
+        Assert.Equal("a.sqs=True b.sqs=True init.sqs=True pic.jpg=False", Pack())
+        Root.Checked = True
+        Assert.Equal("a.sqs=True b.sqs=True init.sqs=True pic.jpg=True", Pack())
     End Sub
 
     <Fact>
