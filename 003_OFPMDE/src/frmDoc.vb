@@ -489,8 +489,8 @@ Public Class frmDoc
                 e.Handled = True
 
             Case Keys.Enter
+                ' The RTB drops this Enter's character while the menu is in view.
                 QKMInsertKeyword()
-                e.SuppressKeyPress = True
 
             Case Keys.Escape
                 QKMHide()

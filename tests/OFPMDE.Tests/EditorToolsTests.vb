@@ -290,6 +290,14 @@ Public Class EditorToolsTests
     End Sub
 
     <Fact>
+    Public Sub QuickKeywordMenu_NextEnterAfterAPickStartsANewLine()
+        Dim box As SHEditBox.RTB = Open("n.sqf", vbTab & vbCrLf)
+        box.SelectionStart = 1
+        Ide.Type("p", "l", "a", "{ENTER}", "{ENTER}", "w", "w")
+        Assert.Equal(vbTab & "Player" & vbLf & vbTab & "ww" & vbLf, box.Text)
+    End Sub
+
+    <Fact>
     Public Sub QuickKeywordMenu_InsertsTheKeywordOutsideQuotes()
         Dim box As SHEditBox.RTB = Open("q.sqs", "player setD" & vbCrLf & "hint ""setD" & vbCrLf)
         Dim qkm As ListBox = M(Doc, "lbQKM"), rg As New SHEditBox.CHARRANGE With {.cpMin = 7, .cpMax = 10}
