@@ -33,7 +33,7 @@ Public Class EditorToolsTests
     Public Sub Dispose() Implements IDisposable.Dispose
         ' Code info still being collected must reach its frame before the frame goes.
         For Each doc As Form In If(G("Docs"), New Form() {})
-            If doc IsNot Nothing Then Pump(doc)
+            If doc IsNot Nothing Then Ide.AwaitCodeInfo(doc)
         Next
         If G("FindReplaceDlg") IsNot Nothing Then G("FindReplaceDlg").Dispose()
         StartUp.GetMethod("DestroyGlobals", All).Invoke(Nothing, Nothing)
@@ -52,19 +52,11 @@ Public Class EditorToolsTests
         Return obj.GetType.GetMethod(name, All).Invoke(obj, args)
     End Function
 
-    ''' <summary>Lets the document's code info timer finish.</summary>
-    Private Shared Sub Pump(ByVal doc As Form)
-        Dim t As Date = Now.AddSeconds(10)
-        Do
-            Application.DoEvents()
-        Loop Until M(doc, "m_CIT") Is Nothing OrElse Now > t
-    End Sub
-
     ''' <summary>Opens the file as File > Open does; returns its editor.</summary>
     Private Function Open(ByVal name As String, ByVal text As String) As SHEditBox.RTB
         File.WriteAllText(Path.Combine(Dir, name), text)
         StartUp.Assembly.GetType("OFPMDE.modFileHandler").GetMethod("FileOpen").Invoke(Nothing, {Path.Combine(Dir, name), False})
-        Pump(Doc)
+        Ide.AwaitCodeInfo(Doc)
         Return M(Doc, "RTB")
     End Function
 
@@ -220,7 +212,7 @@ Public Class EditorToolsTests
         Assert.Equal(14, box.SelectionStart)
         GetType(OFPMDE.CUIProperties).GetField("UnderlineIncorrectCode", All).SetValue(G("UI"), False)
         M(Doc, "ResetCodeInfo")
-        Pump(Doc)
+        Ide.AwaitCodeInfo(Doc)
         Assert.Null(box.m_ErrorRngs)
     End Sub
 

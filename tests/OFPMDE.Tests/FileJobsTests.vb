@@ -149,7 +149,7 @@ Public Class FileJobsTests
     <Fact>
     Public Sub SaveAndEditShortcuts_DoNothingAfterTheLastDocumentIsClosed()
         Ide.Run("modFileHandler", "FileOpen", Script("s.sqs", "~1" & vbCrLf), True)
-        Ide.AwaitCodeInfo()
+        Ide.AwaitCodeInfo(Ide.Doc())
         Ide.Click(frame, "mnuFileCloseFile")
         For Each item As String In {"mnuFileSave", "mnuEditUndo", "mnuEditRedo", "mnuEditCopy", "mnuEditCut", "mnuEditPaste", "mnuEditSelectAll"}
             Ide.Click(frame, item)
@@ -161,7 +161,7 @@ Public Class FileJobsTests
     Public Sub RecentFilesAndProjects_AreListedOpenedAndKeptForTheNextStart()
         Dim p As String = Script("r.sqs", "~1" & vbCrLf)
         Ide.Run("modFileHandler", "FileOpen", p, True)
-        Ide.AwaitCodeInfo()
+        Ide.AwaitCodeInfo(Ide.Doc())
         Ide.Run("modFileHandler", "FileClose", -1, False)
         Ide.G("ProjectHandler").CreateProject(dir)
         Dim file As MenuItem = Ide.M(frame, "mnuFileRecentFiles").MenuItems(0)

@@ -47,14 +47,14 @@ Friend Module Ide
     End Sub
 
     ''' <summary>
-    ''' Lets the current document's code info finish, as it does before a user's next click (a document
-    ''' closed before then leaves the frame waiting for it).
+    ''' Lets the document's code info finish, as it does before a user's next click (a document closed
+    ''' before then leaves the frame waiting for it).
     ''' </summary>
-    Friend Sub AwaitCodeInfo()
+    Friend Sub AwaitCodeInfo(ByVal doc As Object)
         Dim t As Date = Now.AddSeconds(10)
         Do
             Application.DoEvents()
-        Loop Until M(Doc(), "m_CIT") Is Nothing OrElse Now > t
+        Loop Until M(doc, "m_CIT") Is Nothing OrElse Now > t
     End Sub
 
     ''' <summary>The current document (Docs(giCurDoc)).</summary>
