@@ -51,7 +51,7 @@ Friend Module Ide
     ''' before then leaves the frame waiting for it).
     ''' </summary>
     Friend Sub AwaitCodeInfo(ByVal doc As Object)
-        Dim t As Date = Now.AddSeconds(10)
+        Dim t As Date = Now.AddSeconds(30)
         Do
             Application.DoEvents()
         Loop Until M(doc, "m_CIT") Is Nothing OrElse Now > t
@@ -99,11 +99,10 @@ Friend Module Ide
 
     ''' <summary>The frames closed as DestroyGlobals closes them.</summary>
     Friend Sub [Stop]()
-        ' The documents' code info timers end first, while the frame they fill is there.
-        Dim t As Date = Now.AddMilliseconds(300)
-        Do While Now < t
-            Application.DoEvents()
-        Loop
+        ' The documents' code info ends first, while the frame it fills is there.
+        For Each d As Object In If(G("Docs"), New Object() {})
+            If d IsNot Nothing Then AwaitCodeInfo(d)
+        Next
         Run("modStartUp", "DestroyGlobals")
         Application.DoEvents()
     End Sub
