@@ -148,7 +148,7 @@ Public Class CSVParser
             Dim header() As String = ParseRow(m_Lines(hid))
             Dim i16 As Int16
             For i16 = 0 To header.GetUpperBound(0)
-                If header(i16).Trim.ToUpper.Replace("""", String.Empty).CompareTo("COMMENT") = 0 Then Return i16
+                If header(i16) IsNot Nothing AndAlso header(i16).Trim.ToUpper.Replace("""", String.Empty).CompareTo("COMMENT") = 0 Then Return i16
             Next
             Return -1
         End Get
@@ -391,6 +391,7 @@ Public Class CSVParser
 			m_Lines(0) = String.Empty
 			ReDim m_LinesTypes(0)
 			m_LinesTypes(0) = CSV_LINE_TYPES.EMPTY
+			m_CharBytes = m_Enc.GetBytes(String.Join(Environment.NewLine, m_Lines))
 		Else
 			Dim resLines(lc) As String
 			Dim resTypes(lc) As CSV_LINE_TYPES
@@ -456,7 +457,7 @@ Public Class CSVParser
         For i16 = 0 To header.GetUpperBound(0)
             ' The match is case-insensitive on trimmed text. Quotes are not removed, unlike in the
             ' LANGUAGE test.
-            If String.Compare(header(i16).Trim(), headerFieldText.Trim(), True) = 0 Then Return i16
+            If header(i16) IsNot Nothing AndAlso String.Compare(header(i16).Trim(), headerFieldText.Trim(), True) = 0 Then Return i16
         Next
         Return -1
     End Function

@@ -132,6 +132,13 @@ Public Class DebugConsoleManagerTests
     End Sub
 
     <Fact>
+    Public Sub StringtableHeaderWithAnEmptyColumn_TakesTheStrings()
+        File.WriteAllText(Path.Combine(m_Miss, "stringtable.csv"), "LANGUAGE, English,, Czech, COMMENT" & vbLf & "STR_MY_HELLO, Hello,, Ahoj, greeting" & vbLf)
+        Run(m_Miss, Sub(f) Assert.Equal(ST_DC_INSTALL_OK(gnLang), Click(f, "btnInstall")))
+        Assert.Contains("STR_DC_EXECUTE, Execute, Execute, Spustit, runs the command line", Read("stringtable.csv"))
+    End Sub
+
+    <Fact>
     Public Sub InstallTwice_SecondReplacesFirst()
         Run(m_Miss, Sub(f)
                         Click(f, "btnInstall")
