@@ -387,7 +387,7 @@ Public Class CHtmlHelp
             On Error Resume Next
             ' Overwrites the help system's own structure in place. Any error is caught by On Error
             ' Resume Next and becomes a False result.
-            Marshal.StructureToPtr(wt, wtPtr, True)
+            Marshal.StructureToPtr(wt, wtPtr, False)
             wtPtr = IntPtr.Zero
             SetHtmlWinType = (Err.Number = 0)
 
