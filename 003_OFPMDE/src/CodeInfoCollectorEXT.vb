@@ -657,9 +657,9 @@ Friend Class CodeInfoCollectorEXT
                         detectedMark = m_BufText(lngp + 1)
                         Select Case detectedMark
                             Case AscW("/") ' #/ := //
-                                li.Tag = iStartPos - 8
+                                li.Tag = iStartPos - 7
                                 li.SubItems(0).Text = GetRsc("ERR_MACRO_NO_NAME")
-                                m_RTB.AddErrorRange(iStartPos - 8, True, iStartPos - 8, iStartPos - 1)
+                                m_RTB.AddErrorRange(iStartPos - 7, True, iStartPos - 7, iStartPos - 1)
                                 m_ErrorInfoCol.Add(li)
 
                                 iStartPos = lngp + 1
@@ -677,9 +677,9 @@ Friend Class CodeInfoCollectorEXT
                                     ' against endOfLine below.
                                     i2 = Array.IndexOf(m_BufText, star, i2)
                                     If i2 < 0 Then
-                                        li.Tag = iStartPos - 8
+                                        li.Tag = iStartPos - 7
                                         li.SubItems(0).Text = GetRsc("ERR_MACRO_NO_NAME")
-                                        m_RTB.AddErrorRange(iStartPos - 8, True, iStartPos - 8, iStartPos - 1)
+                                        m_RTB.AddErrorRange(iStartPos - 7, True, iStartPos - 7, iStartPos - 1)
                                         m_ErrorInfoCol.Add(li)
 
                                         iStartPos = endOfLine
@@ -693,9 +693,9 @@ Friend Class CodeInfoCollectorEXT
                                         End If
                                     Else
                                         'namerihme *
-                                        li.Tag = iStartPos - 8
+                                        li.Tag = iStartPos - 7
                                         li.SubItems(0).Text = GetRsc("ERR_MACRO_NO_NAME")
-                                        m_RTB.AddErrorRange(iStartPos - 8, True, iStartPos - 8, iStartPos - 1)
+                                        m_RTB.AddErrorRange(iStartPos - 7, True, iStartPos - 7, iStartPos - 1)
                                         m_ErrorInfoCol.Add(li)
 
                                         iStartPos = endOfLine
@@ -733,7 +733,7 @@ Friend Class CodeInfoCollectorEXT
                 Case CHARMARKS.CM_UNPRINTABLE
                     'do nothing
                 Case Else
-                    Return True
+                    Exit For
             End Select
 lngPcontinue:
         Next
