@@ -129,6 +129,10 @@ NextChar:
                     ' The label keeps its '#'. Example: "#loop" at i = 0 with its CR at 5
                     ' reads 5 bytes and gives "#loop".
                     sLabel = New String(m_Enc.GetChars(m_BufText, i, iNextEndOfLine - i)).Trim
+                    If oLvi Is Nothing Then
+                        oLvi = New ListViewItem
+                        oLvi.Tag = iLineNum
+                    End If
                     ' Labels are compared against those already collected, ignoring case, so
                     ' "#Loop" after "#loop" is a duplicate. The duplicate is still added to
                     ' the label list below.
