@@ -627,6 +627,8 @@ Friend Class BisXmlHelpParser
 
         Dim XmlCmdListStart As Boolean
         Dim XmlCmdListDone As Boolean
+        ' Set when the last read already moved the reader to the next node.
+        Dim XmlNodeRead As Boolean
 
         Dim cmdi As BisCommandsCollection.COMMAND_INFO
 
@@ -644,7 +646,8 @@ Friend Class BisXmlHelpParser
         End If
 
         ' Stops at the end of commandlist or at the end of the file.
-        Do Until XmlCmdListDone OrElse Not XMLInput.Read
+        Do Until XmlCmdListDone OrElse Not (XmlNodeRead OrElse XMLInput.Read)
+            XmlNodeRead = False
             If XMLInput.NodeType = System.Xml.XmlNodeType.Element Then
                 'Find commandlist
                 If Not XmlCmdListStart Then
@@ -652,11 +655,13 @@ Friend Class BisXmlHelpParser
                     ' case-sensitively.
                     If XMLInput.Name.CompareTo("commandlist") = 0 Then XmlCmdListStart = True
                 Else
+                    XmlNodeRead = True
                     Select Case XMLInput.Name
                         Case "command"
                             ' A fresh structure per command, so fields absent from one command
                             ' don't carry over from the previous one.
                             cmdi = New BisCommandsCollection.COMMAND_INFO
+                            XmlNodeRead = False
                         Case "name"
                             cmdi.name = XMLInput.ReadElementString
                         Case "loper"
@@ -688,6 +693,8 @@ Friend Class BisXmlHelpParser
                             cmdi.example = XMLInput.ReadElementString
                         Case "exResult"
                             cmdi.exResult = XMLInput.ReadElementString
+                        Case Else
+                            XmlNodeRead = False
                     End Select
                 End If
             ElseIf XMLInput.NodeType = System.Xml.XmlNodeType.EndElement Then
@@ -698,10 +705,14 @@ Friend Class BisXmlHelpParser
                     ' Nothing and their sections are skipped or left empty when displayed.
                     bcc.Add(cmdi)
                     XMLInput.ReadEndElement()
+                    XmlNodeRead = True
                 Else : XMLInput.ReadEndElement()
+                    XmlNodeRead = True
                 End If
             End If
         Loop
+
+        XMLInput.Close()
 
     End Sub
 
