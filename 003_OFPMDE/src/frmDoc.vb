@@ -36,6 +36,7 @@ Public Class frmDoc
     Private m_StoredErrors() As ListViewItem
     Private m_TopClassNode As TreeNode
     Private m_iTopLabelItemID As Integer
+    Private m_iTopErrorItemID As Integer
 
     'in oder to assess if the document was already loaded
     Public Loading As Boolean = True
@@ -220,6 +221,7 @@ Public Class frmDoc
 
         'store errors
         If MDIFrame.lvwErrors.Items.Count() > 0 Then
+            m_iTopErrorItemID = MDIFrame.lvwErrors.TopItem.Index
             ReDim m_StoredErrors(MDIFrame.lvwErrors.Items.Count - 1)
             MDIFrame.lvwErrors.Items.CopyTo(m_StoredErrors, 0)
             MDIFrame.lvwErrors.Items.Clear()
@@ -273,8 +275,8 @@ Public Class frmDoc
             MDIFrame.lvwErrors.Items.Clear()
             MDIFrame.lvwErrors.Items.AddRange(m_StoredErrors)
             MDIFrame.lvwErrors.Items(MDIFrame.lvwErrors.Items.Count - 1).EnsureVisible()
-            If m_iTopLabelItemID < MDIFrame.lvwErrors.Items.Count Then
-                MDIFrame.lvwErrors.Items(m_iTopLabelItemID).EnsureVisible()
+            If m_iTopErrorItemID < MDIFrame.lvwErrors.Items.Count Then
+                MDIFrame.lvwErrors.Items(m_iTopErrorItemID).EnsureVisible()
             End If
             LockWindowUpdate(IntPtr.Zero)
         End If
