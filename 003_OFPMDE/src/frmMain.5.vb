@@ -475,6 +475,7 @@ Partial Public Class frmMain
 
         'new project name dialog
         oFORM.ShowDialog()
+        oFORM.Dispose()
 
     End Sub
     Private Sub mnuFileNewProj_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuFileNewProj.Click
@@ -615,7 +616,14 @@ Partial Public Class frmMain
             iStartPos = 0
             ' iSubLine and fParts are declared for the whole procedure, so they must be reset
             ' after each source line (below) or the next line would start mid-count.
-            Do While iSubLine < fParts
+            Do While iSubLine < fParts OrElse (fParts > 1 AndAlso iStartPos < sLine.Length)
+                'rest of the line goes to the next page
+                If iLinesPrinted + iSubLine >= fLinesPerPage Then
+                    If iStartPos < sLine.Length Then
+                        m_srStringToPrint = New StringReader(sLine.Substring(iStartPos) & vbCrLf & m_srStringToPrint.ReadToEnd())
+                    End If
+                    Exit Do
+                End If
                 sPart = sLine.Substring(iStartPos)
                 If fParts > 1 Then
                     'cut the part until it fits in the page width
@@ -632,7 +640,7 @@ Partial Public Class frmMain
                 iSubLine = iSubLine + 1
 
                 'mark wrapped lines
-                If iSubLine < fParts Then
+                If iSubLine < fParts OrElse (fParts > 1 AndAlso iStartPos < sLine.Length) Then
                     ' A red "}" just right of the drawn text, half a row lower, shows that the
                     ' source line goes on in the next row.
                     ev.Graphics.DrawString("}", m_PrintFont, Brushes.Red, fLeftMargin + MeasureStringWidth(sPart, ev.Graphics, m_PrintFont) + 3, fYPos + m_PrintFont.GetHeight(ev.Graphics) / 2, New StringFormat())
@@ -645,7 +653,7 @@ Partial Public Class frmMain
         Loop
 
         'more pages to print?
-        If Not (sLine Is Nothing) Then
+        If m_srStringToPrint.Peek() <> -1 Then
             ev.HasMorePages = True
         Else
             ev.HasMorePages = False

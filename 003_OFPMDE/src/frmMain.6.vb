@@ -653,6 +653,7 @@ Partial Public Class frmMain
 			' The dialog starts on the project that holds the selected node.
 			.m_StartupProject = ProjectHandler.GetProjID(nodPrj)
 			.ShowDialog()
+			.Dispose()
 		End With
 		
 		NewFile = Nothing
