@@ -697,7 +697,7 @@ Partial Public Class frmMain
 		Dim nodTmp As TreeNode = tvwStruct.SelectedNode
 		
 		' Nodes drawn with image 17 only allow the jump back to the last selected item.
-		If nodTmp.ImageIndex = 17 Then
+		If nodTmp Is Nothing OrElse nodTmp.ImageIndex = 17 Then
 			For Each ctrl In Me.mnucClasses.MenuItems
 				If ctrl IsNot Me.mnucClassesLastItem Then ctrl.Enabled = False
 			Next ctrl

@@ -245,6 +245,9 @@ Public Class EditorToolsTests
         Assert.Equal("B", tvw.SelectedNode.Text)
         M(Frame, "mnucClassesLastItem").PerformClick()
         Assert.Equal("D : B", tvw.SelectedNode.Text)
+        tvw.SelectedNode = Nothing
+        M(Frame, "mnucClasses_Popup", Nothing, EventArgs.Empty)
+        Assert.False(CType(M(Frame, "mnucClassesParent"), MenuItem).Enabled)
     End Sub
 
     <Fact>
