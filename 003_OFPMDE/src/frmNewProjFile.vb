@@ -55,7 +55,7 @@ Public Class frmNewProjFile
     Private Sub TVW_AfterExpand(ByVal sender As Object, _
                                 ByVal e As System.Windows.Forms.TreeViewEventArgs) _
                                 Handles TVW.AfterExpand
-        Dim tvwTmpNode As TreeNode = DirectCast(sender, TreeView).SelectedNode
+        Dim tvwTmpNode As TreeNode = e.Node
         ' Image pairs are 0 collapsed / 1 expanded for index 0 and 2 / 3 otherwise, matching
         ' the 0 and 2 set in FillTVW and GetDirectoryContent.
         If tvwTmpNode.Index = 0 Then
@@ -70,7 +70,7 @@ Public Class frmNewProjFile
     Private Sub TVW_AfterCollapse(ByVal sender As Object, _
                                   ByVal e As System.Windows.Forms.TreeViewEventArgs) _
                                   Handles TVW.AfterCollapse
-        Dim tvwTmpNode As TreeNode = DirectCast(sender, TreeView).SelectedNode
+        Dim tvwTmpNode As TreeNode = e.Node
         If tvwTmpNode.Index = 0 Then
             tvwTmpNode.ImageIndex = 0
             tvwTmpNode.SelectedImageIndex = 0
@@ -216,9 +216,11 @@ Public Class frmNewProjFile
 
     Private Sub GetDirectoryContent(ByVal parentNode As TreeNode)
         Dim di As DirectoryInfo
+        Dim diSubs() As DirectoryInfo = Nothing
         ' A node whose Tag is not a usable directory path is left without children.
         Try
             di = New DirectoryInfo(CType(parentNode.Tag, String))
+            diSubs = di.GetDirectories
         Catch ex As Exception
             Exit Sub
         End Try
@@ -227,7 +229,7 @@ Public Class frmNewProjFile
         Dim fiTmp As DirectoryInfo
 
         ' Lists one level of subfolders only; the nodes added get no children of their own.
-        For Each fiTmp In di.GetDirectories
+        For Each fiTmp In diSubs
             tnTmp = parentNode.Nodes.Add(fiTmp.Name)
             tnTmp.Tag = fiTmp.FullName
             tnTmp.SelectedImageIndex = 2
@@ -250,7 +252,7 @@ Public Class frmNewProjFile
             Return Nothing
         End If
 
-        Dim ac() As Char = New Char() {"*"c, "?"c, "/"c, "\"c, "\"c, "<"c, ">"c}
+        Dim ac() As Char = New Char() {"*"c, "?"c, "/"c, "\"c, ":"c, "|"c, """"c, "<"c, ">"c}
         If sTmp.IndexOfAny(ac) > -1 Then
             Return Nothing
         End If
