@@ -188,7 +188,8 @@ End Structure
                         DOC_TYPE = GetTypeFromExt(oFileInfo.Extension)
                         InfoHeader = GetFileInformationHeader(DOC_TYPE) & Environment.NewLine
                         ' The header is written at the very start of the new file.
-                        oFileStream.Write(System.Text.Encoding.Default.GetBytes(InfoHeader.ToCharArray), 0, InfoHeader.Length)
+                        Dim HeaderBytes As Byte() = System.Text.Encoding.Default.GetBytes(InfoHeader.ToCharArray)
+                        oFileStream.Write(HeaderBytes, 0, HeaderBytes.Length)
                     End If
                     oFileStream.Close()
                     oFileInfo.Refresh()
