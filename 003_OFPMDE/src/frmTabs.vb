@@ -35,7 +35,7 @@ Public Class frmTabs
                 ctlTab.TabPages.RemoveAt(i)
                 Exit For
             End If
-            iPos = iTabDocID
+            iPos = i
         Next i
         ' When the last tab is gone, the strip is hidden and giCurDoc is reset to 0.
         Dim x As Integer = Me.ctlTab.TabPages.Count

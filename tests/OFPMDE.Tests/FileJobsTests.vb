@@ -104,6 +104,21 @@ Public Class FileJobsTests
     End Sub
 
     <Fact>
+    Public Sub CloseButton_SelectsTheTabBeforeTheClosedOne()
+        For Each t As String In {"a", "b", "c", "d", "e"}
+            Ide.Run("modFileHandler", "FileOpen", Script(t & ".txt", t), True)
+        Next
+        Dim tab As TabControl = Ide.M(Ide.G("TopFrame"), "ctlTab")
+        tab.SelectedIndex = 1
+        Ide.Click(Ide.G("TopFrame"), "btnClose")
+        tab.SelectedIndex = 2
+        Ide.Click(Ide.G("TopFrame"), "btnClose")
+        Assert.Equal({"a.txt", "c.txt", "e.txt"}, Tabs().Cast(Of TabPage).Select(Function(p) p.Text.Trim()))
+        Assert.Equal(1, tab.SelectedIndex)
+        Assert.Equal("c.txt", Ide.Doc().FileName)
+    End Sub
+
+    <Fact>
     Public Sub SaveAsCancelled_KeepsTheChangedDocumentOpenOnCloseAndOnExit()
         Ide.Click(frame, "mnuFileNewFileSQF")
         Ide.Doc().RTB.SelectedText = "x"
