@@ -352,6 +352,7 @@ CleanUp:
             GC.Collect()
             Return True
         Catch ex As Exception
+            If MDIFrame Is Nothing OrElse TopFrame Is Nothing Then Throw
             Return False
         End Try
     End Function
