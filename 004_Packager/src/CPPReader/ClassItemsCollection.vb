@@ -79,6 +79,10 @@ Public Class ClassItemsCollection
         m_InnerHashTable.Remove(oItem.Name.ToUpper())
         m_Items.Remove(index)
 
+        For i As Integer = index To m_Items.Count
+            m_InnerHashTable.Item(DirectCast(m_Items.Item(i), CLASSITEM).Name.ToUpper()) = i
+        Next i
+
         oItem = Nothing
         GC.Collect()
     End Sub
