@@ -85,6 +85,7 @@ Public Class ClassNodesCollection
 
         m_InnerHashTable.Remove(oNode.Name.ToUpper())
         m_Nodes.Remove(index)
+        ShiftIndexesAfter(index)
 
         oNode = Nothing
         GC.Collect()
@@ -98,12 +99,22 @@ Public Class ClassNodesCollection
         ' the caller used.
         m_InnerHashTable.Remove(nodeName.ToUpper())
         m_Nodes.Remove(nIndex)
+        ShiftIndexesAfter(nIndex)
 
         GC.Collect()
     End Sub
 
     Public Sub Remove(ByVal theNode As ClassNode)
         Remove(theNode.Name)
+    End Sub
+
+    Private Sub ShiftIndexesAfter(ByVal index As Integer)
+        Dim keys(m_InnerHashTable.Count - 1) As Object
+        m_InnerHashTable.Keys.CopyTo(keys, 0)
+        For Each key As Object In keys
+            Dim n As Integer = CInt(m_InnerHashTable(key))
+            If n > index Then m_InnerHashTable(key) = n - 1
+        Next
     End Sub
 
     ''' <summary>
