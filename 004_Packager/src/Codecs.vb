@@ -209,7 +209,11 @@ ResetAndExit:
     m_BytesIN = compressedBytes
     ReDim m_BytesOUT(65534)
     Me.CreateBitSeparators()
-    Me.DecompressBytes()
+    Try
+      Me.DecompressBytes()
+    Catch x As CompressedDataInvalidException
+      decompressedBytes = Nothing : ChecksumNumber = 0 : Me.ResetVars() : Return -1
+    End Try
     ReDim Preserve m_BytesOUT(m_iWritePos - 1)
     ChecksumNumber = Me.GetChecksumNumber()
     decompressedBytes = m_BytesOUT
@@ -490,7 +494,12 @@ errorHandler:
     Try
       If iCodeWordOffset < iCodeWordLen Then
         For Index As Integer = 0 To iCodeWordLen - 1
-          m_BytesOUT(m_iWritePos) = m_BytesOUT(m_iWritePos - iCodeWordOffset) : m_iWritePos += 1
+          If m_iWritePos < iCodeWordOffset Then
+            m_BytesOUT(m_iWritePos) = Asc(" ")
+          Else
+            m_BytesOUT(m_iWritePos) = m_BytesOUT(m_iWritePos - iCodeWordOffset)
+          End If
+          m_iWritePos += 1
         Next Index
       ElseIf iCodeWordOffset > m_iWritePos Then
         nSpaceBytes = iCodeWordOffset - m_iWritePos
@@ -534,11 +543,11 @@ errorHandler:
   End Sub
 
   Private Sub WriteChecksum()
-    Dim nSumCalculated As Integer
+    Dim nSumCalculated As Long
     For nBytePos As Integer = 0 To m_BytesIN.GetUpperBound(0)
       nSumCalculated += m_BytesIN(nBytePos)
     Next nBytePos
-    Dim sHexChecksum As String = Hex(nSumCalculated).PadLeft(8, "0")
+    Dim sHexChecksum As String = Hex(nSumCalculated And &HFFFFFFFFL).PadLeft(8, "0")
     If m_BytesOUT.GetUpperBound(0) < m_iWritePos + 3 Then ReDim Preserve m_BytesOUT(m_BytesOUT.GetUpperBound(0) + 65535)
     m_BytesOUT(m_iWritePos) = CType("&H" + sHexChecksum.Substring(6, 2), Byte) : m_iWritePos += 1
     m_BytesOUT(m_iWritePos) = CType("&H" + sHexChecksum.Substring(4, 2), Byte) : m_iWritePos += 1
@@ -591,8 +600,8 @@ errorHandler:
     Dim n2MSHBytesTrgt As Integer
     Dim nInBytesUbound As Integer = m_BytesIN.GetUpperBound(0)
     Dim cwAllBits As New BitVector32(0)
-    While nPos <= nInBytesUbound - 4
-      If nRmngBits < 19 Then
+    While nPos <= nInBytesUbound - 4 OrElse nRmngBits >= 9
+      If nRmngBits < 19 AndAlso nPos <= nInBytesUbound - 4 Then
         'Always at least 3 bytes will write in the buffer array (cwBits) - 2 for the code word and 1 for the flags
         Dim cwByteBits As New BitVector32(CType(m_BytesIN(nPos), Integer))
         For Index As Integer = 0 To 7
@@ -643,7 +652,7 @@ errorHandler:
             m_iWritePos += iCodeWordLen
           End If
         Catch x As System.Exception
-          Exit While
+          Throw (New CompressedDataInvalidException("Data that should be decompressed are invalid."))
         End Try
         'Remove first 19 bits (1 flags bit + 13 offset bits + 5 length bits) from the begining of cwBits and decompress the remaining bits
         n2MSHBytesTrgt = cwAllBits.Data >> 19
@@ -659,7 +668,7 @@ errorHandler:
     For lID As Integer = m_BytesIN.GetUpperBound(0) To m_BytesIN.GetUpperBound(0) - 3 Step -1
       lSequence += (Hex(m_BytesIN(lID))).PadLeft(2, "0")
     Next lID
-    GetChecksumNumber = CInt("&H" + lSequence)
+    GetChecksumNumber = BitConverter.ToInt32(BitConverter.GetBytes(CLng("&H" + lSequence)), 0)
   End Function
 
   Private Function GetBlockFlags() As BitVector32

@@ -637,11 +637,11 @@ Cleanup:
     End Function
 
     ''' <summary>
-    ''' A plain Integer sum of the byte values; e.g. 1, 2 and 255 give 258. Nothing gives -1 and
-    ''' an empty array gives 0.
+    ''' The sum of the byte values, kept to its low 32 bits; e.g. 1, 2 and 255 give 258. Nothing
+    ''' gives -1 and an empty array gives 0.
     ''' </summary>
     Private Function CalcChecksum(ByVal decompressedBytes() As Byte) As Integer
-        Dim ret As Integer
+        Dim ret As Long
 
         If decompressedBytes Is Nothing Then Return -1
         If decompressedBytes.GetLength(0) = 0 Then Return 0
@@ -652,7 +652,7 @@ Cleanup:
 
         decompressedBytes = Nothing
 
-        Return ret
+        Return BitConverter.ToInt32(BitConverter.GetBytes(ret), 0)
     End Function
 
     ''' <summary>

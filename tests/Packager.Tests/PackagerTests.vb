@@ -43,6 +43,22 @@ Public Class PackagerTests
         Assert.Equal(File.ReadAllBytes(Path.Combine(root, "src", "scripts", "init.sqs")), File.ReadAllBytes(Path.Combine(root, "mission", "scripts", "init.sqs")))
     End Sub
 
+    ' Its first code word reaches back into the spaces that stand before the data.
+    <Fact>
+    Public Sub CompressedEntryBeginningWithARepeatedPair_IsExtractedByteForByte()
+        Dim root As String = TempDir(), src As String = Path.Combine(root, "src")
+        Directory.CreateDirectory(src)
+        File.WriteAllText(Path.Combine(src, "a.sqs"), "a a a a" & vbLf & "exit" & vbLf)
+        Dim pki As New PACKAGE_INFO With {.PackageFullName = Path.Combine(root, "a.pbo"), .ExtractionPath = src,
+                                          .Files = {New PACKED_FILE_INFO With {.PackedFullName = "a.sqs", .Compressed = True}}}
+        Assert.Equal(1, New Compressor(pki).CompressFolder(root))
+        Dim info As New PACKAGE_INFO, errs As String() = Nothing, anyError As Boolean
+        Call New Extractor(pki.PackageFullName).GetPackageInfo(info)
+        Assert.Equal(1, New Extractor(pki.PackageFullName).ExtractFiles(info, errs, anyError))
+        Assert.False(anyError, String.Join(vbLf, errs))
+        Assert.Equal(File.ReadAllBytes(Path.Combine(src, "a.sqs")), File.ReadAllBytes(Path.Combine(root, "a", "a.sqs")))
+    End Sub
+
     <Fact>
     Public Sub CompressLDF_IsReadBackByExtractLDF()
         Dim root As String = TempDir()
