@@ -136,6 +136,7 @@ CompressionEnd:
         Dim codec As New Codecs
         Dim pq() As Byte
         Dim ldf() As Byte
+        Dim fs As FileStream = Nothing
 
         Try
             If Not Directory.Exists(SaveDirFullName) Then
@@ -152,7 +153,7 @@ CompressionEnd:
 
             ' Only the first file is packed. An empty or missing Files array throws and ends
             ' in False.
-            Dim fs As New FileStream(m_PkI.ExtractionPath & "\" & m_PkI.Files(0).PackedFullName, FileMode.Open, FileAccess.Read)
+            fs = New FileStream(m_PkI.ExtractionPath & "\" & m_PkI.Files(0).PackedFullName, FileMode.Open, FileAccess.Read)
 
             ' The LDF layout is the header, then a 4-byte uncompressed size, then the LZ77
             ' data. A length above Integer range throws.
@@ -172,6 +173,9 @@ CompressionEnd:
         Catch ex As Exception
             CompressLDF = False
         End Try
+
+        If fs IsNot Nothing Then fs.Close()
+        fs = Nothing
 
         pq = Nothing
         ldf = Nothing
