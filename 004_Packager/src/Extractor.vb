@@ -352,7 +352,7 @@ Finish:
 
     ''' <summary>
     ''' Returns the decompressed text, decoded with the system default ANSI code page. Returns
-    ''' Nothing if the file is missing or its title does not match.
+    ''' Nothing if the file is missing, its title does not match or the decompressed size differs.
     ''' </summary>
     Public Function ExtractLDF() As String
         Dim fi As New FileInfo(m_PkI.PackageFullName)
@@ -365,7 +365,10 @@ Finish:
         Dim checksum As Integer
         Dim iDecodedBytesCount As Integer = ReadLDFHeader()
 
-        If iDecodedBytesCount = -1 Then Return Nothing
+        If iDecodedBytesCount = -1 Then
+            CloseFile()
+            Return Nothing
+        End If
 
         Dim encoder As New Codecs
         Dim encoding As System.Text.Encoding = System.Text.Encoding.Default
@@ -373,9 +376,10 @@ Finish:
         Try
             ' Everything after the header up to the end of the file is treated as the
             ' compressed payload.
-            ReDim encodedBytes(CInt(m_FS.Length - m_FS.Position))
+            ReDim encodedBytes(CInt(m_FS.Length - m_FS.Position) - 1)
             m_FS.Read(encodedBytes, 0, CInt(m_FS.Length - m_FS.Position))
             If iDecodedBytesCount <> encoder.DecompressionLZ77(encodedBytes, decodedBytes, checksum) Then
+                Exit Try
             End If
             strLdf = New String(encoding.GetChars(decodedBytes))
         Catch ex As Exception
@@ -701,10 +705,11 @@ Cleanup:
             End If
             If Not Directory.Exists(m_PkI.ExtractionPath) Then Directory.CreateDirectory(m_PkI.ExtractionPath)
             If Not Directory.Exists(pfi.ExtractionDir) Then Directory.CreateDirectory(pfi.ExtractionDir)
-            Dim fs As New FileStream(pfi.ExtractionDir & "\" & pfi.Name, FileMode.OpenOrCreate, FileAccess.Write)
-            fs.SetLength(decompressedBytes.GetLength(0))
-            fs.Write(decompressedBytes, 0, decompressedBytes.GetLength(0))
-            fs.Close()
+            Using fs As New FileStream(pfi.ExtractionDir & "\" & pfi.Name, FileMode.OpenOrCreate, FileAccess.Write)
+                fs.SetLength(decompressedBytes.GetLength(0))
+                fs.Write(decompressedBytes, 0, decompressedBytes.GetLength(0))
+                fs.Close()
+            End Using
             ' Set after Close, so the write itself does not replace the time.
             If pfi.FileTimeStamp <> 0 Then fi.LastWriteTime = DateTimeFromUnixTimeStamp(pfi.FileTimeStamp, True)
             decompressedBytes = Nothing
