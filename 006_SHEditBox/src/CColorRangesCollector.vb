@@ -291,8 +291,8 @@ NextChar:
                                     Exit For
                             End Select
                         Next
-                        ' The byte at iScan is handled here; the loop resumes after it.
-                        iPos = iScan
+                        ' The loop resumes on the byte at iScan, so a closing quote there is still handled.
+                        iPos = iScan - 1
                     End If
 
                 Case 10, 13
@@ -304,13 +304,13 @@ NextChar:
                         m_ColorRanges(iIdx).ChRg.cpMax = iPos
                         m_ColorRanges(iIdx).Chars = m_Enc.GetChars(m_RTB.m_CharBytes, m_ColorRanges(iIdx).ChRg.cpMin, m_ColorRanges(iIdx).ChRg.cpMax - m_ColorRanges(iIdx).ChRg.cpMin)
                         bRangeOpen = False
-                        ' Skips blanks and further breaks, so the next non-blank byte is seen with
-                        ' bLineStart still True.
-                        For iScan = iPos To m_iEndPos
-                            If m_RTB.m_CharBytes(iScan) > 32 Then Exit For
-                        Next
-                        iPos = iScan - 1
                     End If
+                    ' Skips blanks and further breaks, so the next non-blank byte is seen with
+                    ' bLineStart still True.
+                    For iScan = iPos To m_iEndPos
+                        If m_RTB.m_CharBytes(iScan) > 32 Then Exit For
+                    Next
+                    iPos = iScan - 1
 
                 Case 34
                     bLineStart = False

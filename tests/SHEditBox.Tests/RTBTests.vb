@@ -129,6 +129,14 @@ Public Class RTBTests
         Assert.True(Has(str, Color.Magenta) AndAlso Not Has(str, Color.Blue))
     End Sub
 
+    <Fact>
+    Public Sub SqsQuoteClosedAfterATabAndIndentedCommentAreDrawnInTheirColours()
+        Load(DOC_TYPES.SQS, "hint ""a" & vbTab & """ hint" & vbCrLf & "exit" & vbCrLf & "  ; hint")
+        Dim kwd = Drawn(10, 14), comment = Drawn(22, 28)
+        Assert.True(Has(kwd, Color.Blue) AndAlso Not Has(kwd, Color.Magenta))
+        Assert.True(Has(comment, Color.Green) AndAlso Not Has(comment, Color.Blue))
+    End Sub
+
     <Theory>
     <InlineData(DOC_TYPES.SQF)>
     <InlineData(DOC_TYPES.EXT)>
