@@ -73,7 +73,7 @@ Friend Class CColorRangesCollectorCSV
                 If m_RTB.m_CharBytes(j) > 32 Then Exit For
             Next
             ' A stretch of blanks that reaches m_iEndPos ends the scan.
-            If j >= m_iEndPos Then Exit For ' Must be an empty row
+            If j > m_iEndPos Then Exit For ' Must be an empty row
             i = j
             bIsEmptyRow = True
             iFieldCount = 0
@@ -249,7 +249,7 @@ Friend Class CColorRangesCollectorCSV
         Dim i As Integer
         Dim j As Integer
         For i = iFirstByteOfLine To m_iEndPos
-            If m_RTB.m_CharBytes(i) = 10 OrElse m_RTB.m_CharBytes(i) = 13 OrElse i = m_iEndPos Then
+            If m_RTB.m_CharBytes(i) = 10 OrElse m_RTB.m_CharBytes(i) = 13 OrElse (i = m_iEndPos AndAlso m_RTB.m_CharBytes(i) <= 32) Then
                 iEOL = i
                 bIsEmptyLine = True
                 Return False
@@ -318,7 +318,7 @@ Friend Class CColorRangesCollectorCSV
         Dim iMaxId As Integer = 0
         Dim i As Integer
 
-        If m_RTB.m_CharBytes(i) <> 9 Then
+        If m_RTB.m_CharBytes(m_iStartPos) <> 9 Then
             ReDim Preserve m_ColorRanges(iMaxId)
             m_ColorRanges(iMaxId).ChRg.cpMin = m_iStartPos
             m_ColorRanges(iMaxId).ChRg.cpMax = m_iEndPos
