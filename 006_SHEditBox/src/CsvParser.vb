@@ -48,9 +48,9 @@ Friend Class CsvParser
         End Try
         For i = 0 To j
             Select Case m_RTB.m_CharBytes(i)
-                ' Control bytes before the header are skipped. Only CR counts a line, so with
-                ' LF-only line ends the header line number stays 0.
-                Case Is < 32
+                ' Control bytes and spaces before the header are skipped. Only CR counts a line, so
+                ' with LF-only line ends the header line number stays 0.
+                Case Is <= 32
                     If m_RTB.m_CharBytes(i) = 13 Then iLineCntr += 1
                 Case Else
                     ' The header ends at the first CR or LF, or runs to the end of the buffer if
@@ -94,7 +94,7 @@ Friend Class CsvParser
             End Select
         Next
 
-        ' Reached only when every byte in the buffer is below 32.
+        ' Reached only when every byte in the buffer is 32 or below.
         m_RTB.m_CSVHeaderError = CSV_HEADER_ERRORS.UNSPECIFIED
         m_RTB.m_sCSVHeader = Nothing
         Return False
@@ -168,6 +168,8 @@ Friend Class CsvParser
                                             ReDim Preserve oLstViewItems(iRowNbr)
                                             oLstViewItems(iRowNbr) = oLstItm
                                             bFieldEnd = True
+                                        Else
+                                            j += 1
                                         End If
                                     ElseIf m_RTB.m_CharBytes(j) = 34 Then
                                         oLstItm = New ListViewItem
