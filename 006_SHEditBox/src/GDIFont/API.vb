@@ -16,7 +16,7 @@ Public Class API
          ByVal lParam As IntPtr _
          ) As Int32
 
-    Public Const STAMP_DESIGNVECTOR As Int32 = 134289664
+    Public Const STAMP_DESIGNVECTOR As Int32 = &H8007664
 
     'lfCharSet Constants
     Public Const DEFAULT_CHARSET As Byte = 1
