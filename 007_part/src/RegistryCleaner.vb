@@ -284,6 +284,8 @@ Public Class RegistryCleaner
                 Else
                     extkey.Close()
                 End If
+            ElseIf Not (extkey Is Nothing) Then
+                extkey.Close()
             End If
 
             ' Explorer's per-user Open With list is cleaned for every extension, even when the
