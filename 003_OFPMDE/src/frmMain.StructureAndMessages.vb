@@ -9,7 +9,7 @@ Partial Public Class frmMain
 	' Image indexes of ilTVWProj used by the structure tree's nodes.
 	Private Enum eTreeViewIcons
 		Folder = 2
-		Class_Renamed = 16
+		[Class] = 16
 	End Enum
 	
 	'Handles open file
@@ -97,7 +97,7 @@ Partial Public Class frmMain
         Dim ii As TreeNode
         For i = 0 To iTreeNodeCount
             ii = CType(nodesParent.Item(i), TreeNode)
-            If ii.ImageIndex = eTreeViewIcons.Class_Renamed Then
+            If ii.ImageIndex = eTreeViewIcons.[Class] Then
                 If ii.Text.Trim.IndexOf(sBaseClassName) = 0 Then
                     If ii.Text.Trim.Length = sBaseClassName.Length _
                         OrElse ((ii.Text.Trim.Length > sBaseClassName.Length) AndAlso _
