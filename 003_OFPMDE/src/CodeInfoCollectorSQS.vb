@@ -148,7 +148,7 @@ NextChar:
                         Try
                             m_ErrorInfoCol.Add(oLvi)
                         Catch ex As Exception
-                            m_ErrorInfoCol.Add(CType(oLvi, ListViewItem).Clone())
+                            m_ErrorInfoCol.Add(oLvi.Clone())
                         End Try
                         m_RTB.AddErrorRange(iLineNum, False)
                         oLvi = Nothing
@@ -159,7 +159,7 @@ NextChar:
                     Try
                         m_CodeInfoCol.Add(oLvi)
                     Catch ex As Exception
-                        m_CodeInfoCol.Add(CType(oLvi, ListViewItem).Clone())
+                        m_CodeInfoCol.Add(oLvi.Clone())
                     End Try
                     oLvi = Nothing
                 End If
