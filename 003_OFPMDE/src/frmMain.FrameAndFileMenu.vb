@@ -520,7 +520,6 @@ Partial Public Class frmMain
         JobName = Docs(giCurDoc).FileName
 
         'create a printing document
-        pd = New PrintDocument
         pd = New PrintDocument()
         pd.DocumentName = JobName
 
