@@ -427,55 +427,59 @@ Module modFileHandler
             Return sFileInfoHeader
         End Try
 
-        Do While Not bEndOfFile AndAlso XmlReader.Read
-            If XmlReader.NodeType = XmlNodeType.Element Then
-                Select Case XmlReader.Name
-                    Case "file"
-                        'Does the current cfg file match our language or the current file type?
-                        If XmlReader.HasAttributes Then
-                            ' A file element matches only with exactly two attributes: type first,
-                            ' then language. Both are compared case-sensitively. The type is
-                            ' compared to the upper-case extension.
-                            If XmlReader.AttributeCount = 2 Then
-                                'Move to the 1st attribute
-                                XmlReader.MoveToFirstAttribute()
+        ' The file is opened at the first Read; a missing or malformed file gives no header.
+        Try
+            Do While Not bEndOfFile AndAlso XmlReader.Read
+                If XmlReader.NodeType = XmlNodeType.Element Then
+                    Select Case XmlReader.Name
+                        Case "file"
+                            'Does the current cfg file match our language or the current file type?
+                            If XmlReader.HasAttributes Then
+                                ' A file element matches only with exactly two attributes: type first,
+                                ' then language. Both are compared case-sensitively. The type is
+                                ' compared to the upper-case extension.
+                                If XmlReader.AttributeCount = 2 Then
+                                    'Move to the 1st attribute
+                                    XmlReader.MoveToFirstAttribute()
 
-                                'Is the type attribute matching our file type?
-                                If XmlReader.Name.CompareTo("type") = 0 Then
-                                    If XmlReader.Value = sType Then
+                                    'Is the type attribute matching our file type?
+                                    If XmlReader.Name.CompareTo("type") = 0 Then
+                                        If XmlReader.Value = sType Then
 
-                                        XmlReader.MoveToNextAttribute()
+                                            XmlReader.MoveToNextAttribute()
 
-                                        'Is the language attribute matching our cfg file?
-                                        If XmlReader.Name.CompareTo("language") = 0 Then
-                                            If XmlReader.Value = sCfgLanguage Then
-                                                bDoesHeaderExist = True
+                                            'Is the language attribute matching our cfg file?
+                                            If XmlReader.Name.CompareTo("language") = 0 Then
+                                                If XmlReader.Value = sCfgLanguage Then
+                                                    bDoesHeaderExist = True
+                                                End If
                                             End If
+
                                         End If
-
                                     End If
+
                                 End If
-
                             End If
-                        End If
 
-                    Case "information"
-                        ' The flag is never reset, so the first information element read after any
-                        ' matching file element is used.
-                        If bDoesHeaderExist Then
-                            Try
-                                'Get the text of this element
-                                sFileInfoHeader = XmlReader.ReadElementString.Trim()
-                            Catch ex As Exception
-                            End Try
+                        Case "information"
+                            ' The flag is never reset, so the first information element read after any
+                            ' matching file element is used.
+                            If bDoesHeaderExist Then
+                                Try
+                                    'Get the text of this element
+                                    sFileInfoHeader = XmlReader.ReadElementString.Trim()
+                                Catch ex As Exception
+                                End Try
 
-                            Exit Do
-                        End If
-                End Select
-            End If
-        Loop
-
-        XmlReader.Close()
+                                Exit Do
+                            End If
+                    End Select
+                End If
+            Loop
+        Catch ex As Exception
+        Finally
+            XmlReader.Close()
+        End Try
 
         ' Empty when no matching header is found.
         Return sFileInfoHeader

@@ -32,6 +32,10 @@ Public Class FileJobsTests
         Ide.Click(frame, "mnuFileNewFileCSV")
         Assert.Equal("", Ide.Doc().RTB.Text)
         Assert.Equal(2, Tabs().Count)
+        ' Without the header file a new script is opened empty.
+        StartUpTests.Field("FILEINFO_FILE").SetValue(Nothing, Path.Combine(dir, "missing.xml"))
+        Ide.Click(frame, "mnuFileNewFileSQS")
+        Assert.Equal("", Ide.Doc().RTB.Text)
     End Sub
 
     <Fact>
