@@ -168,7 +168,7 @@ Module modGlb
             If sProgramPath Is Nothing Then
                 System.Diagnostics.Process.Start(fi.FullName)
             Else
-                System.Diagnostics.Process.Start(sProgramPath, fi.FullName)
+                System.Diagnostics.Process.Start(sProgramPath, """" & fi.FullName & """")
             End If
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Exclamation Or MsgBoxStyle.OKOnly, THIS_APP)
@@ -187,7 +187,7 @@ Module modGlb
             If bJustShowUpPboManager Then
                 PBOManager = Process.Start(PBO_MANAGER_EXE)
             Else
-                PBOManager = Process.Start(PBO_MANAGER_EXE, sFileOrDirFullName)
+                PBOManager = Process.Start(PBO_MANAGER_EXE, """" & sFileOrDirFullName & """")
             End If
         ElseIf PBOManager.HasExited Then
             PBOManager.Dispose()
@@ -195,7 +195,7 @@ Module modGlb
             If bJustShowUpPboManager Then
                 PBOManager = Process.Start(PBO_MANAGER_EXE)
             Else
-                PBOManager = Process.Start(PBO_MANAGER_EXE, sFileOrDirFullName)
+                PBOManager = Process.Start(PBO_MANAGER_EXE, """" & sFileOrDirFullName & """")
             End If
         End If
 

@@ -212,13 +212,13 @@ Public Class OptionsTests
         M(dlg, "tbPathsMP3").Text = Path.Combine(dir, "missing")
         Raise(dlg, "btnSaveExit_Click")
         Assert.Null(M(UI, "ExternalPrograms").MP3)
-        File.WriteAllText(player & ".ogg", "")
-        Run("modGlb.OpenExternalyHandledFile", New FileInfo(player & ".ogg"))
+        File.WriteAllText(player & " song.ogg", "")
+        Run("modGlb.OpenExternalyHandledFile", New FileInfo(player & " song.ogg"))
         For i As Integer = 1 To 50
             If File.Exists(player & ".out") Then Exit For
             Threading.Thread.Sleep(200)
         Next
-        Assert.Equal(player & ".ogg", File.ReadAllText(player & ".out").Trim())
+        Assert.Equal(player & " song.ogg", File.ReadAllText(player & ".out").Trim())
     End Sub
 
     <Fact>

@@ -73,7 +73,7 @@ Public Class ToolsTests
         Dim frame As OFPMDE.frmMain = NewFrame()
         ' As modStartUp gives it beside OFPMDE.exe (the test host runs from elsewhere).
         StartUpTests.Field("PBO_MANAGER_EXE").SetValue(Nothing, Path.Combine(AppDir, "PBOManager.exe"))
-        Dim sDir As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Dim sDir As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() & " mission")
         Directory.CreateDirectory(sDir)
         Dim tvw As TreeView = CType(frame.Controls.Find("tvwProj", True)(0), TreeView)
         tvw.SelectedNode = tvw.Nodes.Add(sDir)
