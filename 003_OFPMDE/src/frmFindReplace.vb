@@ -1385,8 +1385,13 @@ Public Class frmFindReplace
             m_FRI.State = FR_STATE.FIND_IN
             m_FRI.File = CType(f, FileSystemInfo).FullName
         End If
-        ' The bytes are loaded before the extension check, so a skipped file is still read.
-        GetCharBytes()
+        ' The bytes are loaded before the extension check, so a skipped file is still read. A file
+        ' that cannot be read is skipped, and the search goes on with the next one.
+        Try
+            GetCharBytes()
+        Catch ex As Exception
+            Return False
+        End Try
         m_FRI.StartPosition = 0
 
         Try

@@ -185,7 +185,11 @@ Public Class EditorToolsTests
         M(dlg, "btnChoiceFindInFiles_MouseDown", M(dlg, "btnChoiceFindInFiles"), Nothing)
         Dim lvw As ListView = M(dlg, "lvwResults")
         lvw.Items(0).Checked = True
-        Find("hint", "rbDown", True)
+        ' A file that cannot be read (held by another) is skipped, and the search goes on.
+        File.WriteAllText(Path.Combine(Dir, "held.sqs"), "hint 4")
+        Using held As New FileStream(Path.Combine(Dir, "held.sqs"), FileMode.Open, FileAccess.ReadWrite, FileShare.None)
+            Find("hint", "rbDown", True)
+        End Using
         Assert.Equal(Path.Combine(Dir, "a.sqs") & " (open)|" & b, Texts(lvw.Items))
         M(dlg, "mnuCheckClosed").PerformClick()
         Assert.Equal({False, True}, lvw.Items.Cast(Of ListViewItem).Select(Function(i) i.Checked))
