@@ -128,6 +128,9 @@ Friend NotInheritable Class CCodeInfoTimer
 
 	Private Sub GetCodeInfoCallback(ByVal oRTB As Object) ' prototype as System.Threading.TimerCallback
 		Dim pCodeInfo As CodeInfoCollector
+		' Errors are ignored, so that none ends the process from the thread pool and exitFlag is
+		' still set for the Tick loop to end.
+		On Error Resume Next
 
 		' The collectors fill the main frame's lists and ask the editor for lines. Windows runs such
 		' window messages on the window's own thread; Mono's controls need Invoke for that.
@@ -146,8 +149,6 @@ Friend NotInheritable Class CCodeInfoTimer
 			Case SHEditBox.DOC_TYPES.EXT, SHEditBox.DOC_TYPES.SQM, SHEditBox.DOC_TYPES.CNF, SHEditBox.DOC_TYPES.CPP, SHEditBox.DOC_TYPES.H
 				pCodeInfo = New CodeInfoCollectorEXT(oRTB, m_arrNewTreeNodes)
 		End Select
-		' From here on errors are ignored, so exitFlag is still set and the Tick loop can end.
-		On Error Resume Next
 
 		m_Timer.Dispose()
 		m_Timer = Nothing
