@@ -22,6 +22,7 @@ Public Class CPPParserTests
         Assert.Same(oRoot.Nodes("Base"), oCfg.Nodes("Child").BaseClassNode)
         Assert.Same(oCfg.Nodes("Inner"), oCfg.Nodes("Sub").BaseClassNode)
         Assert.Same(oCfg, oCfg.Nodes("Sub").ParentNode)
+        Assert.Same(oCfg, oCfg.Nodes.AddNew("Added").ParentNode)
 
         Dim r As CLASSRANGE = oCfg.ClassRange
         Assert.Equal(sText.IndexOf("CfgX"), r.cpFirst)

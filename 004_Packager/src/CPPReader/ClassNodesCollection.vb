@@ -48,7 +48,7 @@ Public Class ClassNodesCollection
     End Property
 
     Public Function AddNew(ByVal className As String) As ClassNode
-        Dim oNode As New ClassNode
+        Dim oNode As New ClassNode(m_Owner)
         oNode.Name = className
         ' Add returns the new 1-based index, which is used here to fetch the stored node back.
         Return DirectCast(m_Nodes(Add(oNode)), ClassNode)
